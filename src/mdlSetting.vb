@@ -679,7 +679,7 @@ Module mdlSetting
             ' The progress window is closed and wait cursors reset first, so neither stays up
             ' while the modal box waits.
             g_frmProgressBar.F_PROGRESSClose()
-            My.Forms.frmB2indexMain.Cursor = Cursors.Default
+            My.Forms.frmMain.Cursor = Cursors.Default
             frmC_Input.Cursor = Cursors.Default
             frmC_CheckIndex.Cursor = Cursors.Default
             frmC_Edit.Cursor = Cursors.Default

@@ -1125,5 +1125,55 @@ Module mdlglobal
         Public Const Def_TreeViewIndex As String = "2"
     End Structure
 
+#Region "frmMain（3タブ）用"
+    ''' <summary>
+    ''' frmMain の並び順コンボの項目。g_DefSortName と同じ 6 つを、frmMain が使う番号で並べ直したもの：
+    ''' 0 索引ID順, 1 分類順, 2 画数順, 3 取込順, 4 索引ID順2, 5 画数順2。
+    ''' </summary>
+    Public g_SortName() As String = {g_DefSortName(0), g_DefSortName(2), g_DefSortName(3), g_DefSortName(5), g_DefSortName(1), g_DefSortName(4)}
+    ''' <summary>
+    ''' 入力欄の背景色。(0) 使用不可、(1) 使用可。
+    ''' </summary>
+    Public g_BackColor() As System.Drawing.Color = {System.Drawing.SystemColors.Control, System.Drawing.Color.White}
+
+    ''' <summary>
+    ''' 最後に読み込んだ、または保存した画面の設定。F_SaveKakunin が今の画面と比べる。
+    ''' </summary>
+    Public g_DialogPara As IndexDialogPara
+    ''' <summary>
+    ''' frmMain の設定ファイル名。g_B2iFilename と同じ値で、新規のときは g_NewNameB2i。
+    ''' </summary>
+    Public Property g_INISetName As String
+        Get
+            Return g_B2iFilename
+        End Get
+        Set(ByVal value As String)
+            g_B2iFilename = value
+        End Set
+    End Property
+
+    '外部参照ファイル名（F_FNAMESet で設定）
+    Public g_KankyoSetFile As String = ""
+    Public g_IMFileName As String = ""
+    Public g_ExcelFile As String = ""
+    Public g_SAKUIDTable As String = ""
+    Public g_KASHIRATable As String = ""
+    Public g_SAKULAYOUTTable As String = ""
+    Public g_NUMBERTable As String = ""
+    Public g_GAIJITable As String = ""
+
+    '環境設定（F_INISet で設定）
+    Public g_MakeIndexErrCheck As Boolean = False
+
+    'テーブルデータ（F_LoadTable で設定）
+    Public g_GAIJITableData As List(Of TableOneData)
+    Public g_KATATableData As List(Of TableOneData)
+    Public g_SAKUIDTableData As List(Of TableOneData)
+    Public g_NUMBERTableData As List(Of TableOneData)
+    Public g_NUMBERTableKUGIRI As String
+    Public g_KASHIRATableData As List(Of TableOneData)
+    Public g_SAKULAYOUTTableData As List(Of String)
+    Public g_indexAllData As List(Of IndexPara)
+#End Region
 
 End Module
