@@ -1512,7 +1512,7 @@ Module mdlExecution
 
             'C　POSIタグを削除　ページ情報を含めない場合
             If PageInfo = False AndAlso InStr(Readstr, "<C POSI") > 0 Then
-                While InStr(Readstr, "<C POSI") <= -1
+                While InStr(Readstr, "<C POSI") > 0
                     Readstr = Regex.Replace(Readstr, "<C POSI([^<>]+)>", "")
                 End While
             End If
