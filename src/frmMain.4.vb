@@ -340,4 +340,30 @@ Partial Friend Class frmMain
     End Sub
 #End Region
 
+    '-----------------------------------------------------------------------------------------------------------
+    '機能：ファイル選択ダイアログ
+    '   Filter        In  フィルタ
+    '   Title         In  タイトル
+    '   Mode          In  0:開く（OpenFileDialog） 1:保存（SaveFileDialog）
+    '   戻り値        Out 選択したファイル名（キャンセル時は ""）
+    '-----------------------------------------------------------------------------------------------------------
+    Public Function F_ButtonSelect(ByVal Filter As String, ByVal Title As String, ByVal Mode As Integer) As String
+        Dim Dialog As FileDialog
+        Try
+            If Mode = 0 Then
+                Dialog = OpenFileDialog
+            Else
+                Dialog = SaveFileDialog
+            End If
+            Dialog.FileName = ""
+            Dialog.Filter = Filter
+            Dialog.Title = Title
+            If Dialog.ShowDialog() = DialogResult.OK Then
+                Return Dialog.FileName
+            End If
+        Catch ex As Exception
+        End Try
+        Return ""
+    End Function
+
 End Class
