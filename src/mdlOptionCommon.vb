@@ -90,7 +90,7 @@ Module mdlOptionCommon
     End Function
     ''ファイルのエンコード取得
     Public Declare Function GetEncodingType Lib "CodeConvert.dll" (ByVal FileName As String) As Integer
-    Public Declare Function GetEncodingType2 Lib "CodeConvert.dll" (ByVal FileName As String) As Integer
+    Public Declare Function GetEncodingType2 Lib "CodeConvert.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal FileName As String) As Integer
 
     '６．エンコード変換処理
     Public Function F_GetFileEncodeNo(ByVal FileName As String, ByRef EncodeNo As Integer, ByRef ErrMessage As String) As Boolean
@@ -134,9 +134,9 @@ Module mdlOptionCommon
     Public Declare Function IsMdsCode Lib "CodeConvert.dll" (ByVal codeString As String) As Boolean
     Public Declare Sub IsEscSpecial Lib "CodeConvert.dll" (ByVal flag As Boolean)
     Public Declare Sub ShareExclusive Lib "CodeConvert.dll" (ByVal flag As Boolean)
-    Public Declare Function CvtSjis2UnicodeFile Lib "CodeConvert.dll" (ByVal sjisFile As String, ByVal unicodeFile As String) As Boolean
-    Public Declare Function CvtUnicodeS2UnicodeGFile Lib "CodeConvert.dll" (ByVal unicodeFile As String, ByVal sjisFile As String) As Boolean
-    Public Declare Function CvtUnicode2SjisFile Lib "CodeConvert.dll" (ByVal unicodeFile As String, ByVal sjisFile As String) As Boolean
+    Public Declare Function CvtSjis2UnicodeFile Lib "CodeConvert.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal sjisFile As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal unicodeFile As String) As Boolean
+    Public Declare Function CvtUnicodeS2UnicodeGFile Lib "CodeConvert.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal unicodeFile As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal sjisFile As String) As Boolean
+    Public Declare Function CvtUnicode2SjisFile Lib "CodeConvert.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal unicodeFile As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal sjisFile As String) As Boolean
     Public Declare Function CvtSjis2UnicodeString Lib "CodeConvert.dll" (ByVal sjisStr As String) As IntPtr
     Public Declare Function CvtUnicode2SjisString Lib "CodeConvert.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal unicodeStr As String) As IntPtr
     Public Declare Sub FreeLastMemory Lib "CodeConvert.dll" ()
@@ -842,7 +842,7 @@ Module mdlOptionCommon
             Return (False)
         End Try
     End Function
-    Declare Function FindExecutable Lib "shell32.dll" (ByVal lpFile As String, ByVal lpDirectory As String, ByVal lpResult As System.Text.StringBuilder) As Integer
+    Declare Function FindExecutable Lib "shell32.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpFile As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpDirectory As String, ByVal lpResult As System.Text.StringBuilder) As Integer
     Public Function F_GetOSVersion(ByRef windowsName As String) As Boolean
         'OSのバージョン（Windows 2000, XP...etc)を取得する関数
 
