@@ -2,6 +2,50 @@ Partial Friend Class frmMain
     Inherits System.Windows.Forms.Form
 
 #Region "Windows フォーム デザイナで生成されたコード "
+    Public Sub New()
+        MyBase.New()
+        'この呼び出しは、Windows フォーム デザイナで必要です。
+        InitializeComponent()
+    End Sub
+    'Form は、コンポーネント一覧に後処理を実行するために dispose をオーバーライドします。
+    Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
+        If Disposing Then
+            If Not components Is Nothing Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(Disposing)
+    End Sub
+    'Windows フォーム デザイナで必要です。
+    Private components As System.ComponentModel.IContainer
+    Public ToolTip1 As System.Windows.Forms.ToolTip
+    Friend SaveFileDialog As System.Windows.Forms.SaveFileDialog
+    Public SSTab_TabPage0 As System.Windows.Forms.TabPage
+    Public SSTab_TabPage1 As System.Windows.Forms.TabPage
+    Public SSTab_TabPage2 As System.Windows.Forms.TabPage
+    Public WithEvents ProofEdit As System.Windows.Forms.Button
+    Public WithEvents B2FileDel0 As System.Windows.Forms.Button
+    Public WithEvents B2FileAdd0 As System.Windows.Forms.Button
+    Public Label8 As System.Windows.Forms.Label
+    Public B2FileLabel0 As System.Windows.Forms.Label
+    Public Frame3 As System.Windows.Forms.GroupBox
+    Public Label14 As System.Windows.Forms.Label
+    Public P2_SameRangeLabel As System.Windows.Forms.Label
+    Public P2_SameRangeBetweenLabel As System.Windows.Forms.Label
+    Public Label17 As System.Windows.Forms.Label
+    Public Frame4 As System.Windows.Forms.GroupBox
+    Public Label3 As System.Windows.Forms.Label
+    Public Label4 As System.Windows.Forms.Label
+    Public Label10 As System.Windows.Forms.Label
+    Public Label1 As System.Windows.Forms.Label
+    Public B2FileLabel2 As System.Windows.Forms.Label
+    Public Label6 As System.Windows.Forms.Label
+    Public Label7 As System.Windows.Forms.Label
+    Public SaveLabel4 As System.Windows.Forms.Label
+    Public WithEvents B2FileEdit2 As System.Windows.Forms.Button
+    Public WithEvents B2FileDel2 As System.Windows.Forms.Button
+    Public WithEvents B2FileAdd2 As System.Windows.Forms.Button
+    Public WithEvents ReplaceBut As System.Windows.Forms.Button
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmMain))

@@ -98,7 +98,7 @@ Partial Friend Class frmMain
     '====================
     'フォーム初期化・終了処理
     '====================
-    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The named mutex is held in a field for the life of the form. WaitOne(0) returns at once,
         ' and False means another process already owns "B2index", so this copy ends without
         ' loading anything.
@@ -284,7 +284,7 @@ Partial Friend Class frmMain
         End Try
 
     End Function
-    Private Sub frmMain_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmMain_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         Dim i As Short
         Dim SaveKakunin As Boolean
 
@@ -354,7 +354,7 @@ Partial Friend Class frmMain
             B2FileEdit0.Enabled = False
         End If
     End Sub
-    Private Sub InFileEditBut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub InFileEditBut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles InFileEditBut.Click
         '入力ファイルを指定されている
         If P2_inFileNameText.Text = "" Then
             MessageBox.Show("入力ファイルが指定されていないため、編集できません。", g_AppliTitle, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)

@@ -639,9 +639,9 @@ Partial Friend Class frmMain
 	End Sub
 	
 	''' <summary>
-	''' Has no Handles clause and is reached through ProofreadingList_DoubleClick.
+	''' Also reached through ProofreadingList_DoubleClick.
 	''' </summary>
-	Private Sub ProofEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+	Private Sub ProofEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProofEdit.Click
 		Dim NewName As String
 		
 		If P1_MarkerFileList.SelectedIndex = - 1 Then
@@ -683,10 +683,9 @@ Partial Friend Class frmMain
 	End Sub
 	
 	''' <summary>
-	''' Has no Handles clause. An empty result means the dialog was cancelled and the text box is
-	''' kept.
+	''' An empty result means the dialog was cancelled and the text box is kept.
 	''' </summary>
-	Private Sub ReplaceBut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+	Private Sub ReplaceBut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReplaceBut.Click
 		Dim GetFile As String
 		GetFile = F_ButtonSelect("テキストファイル（*.txt）|*.txt|全てのファイル（*.*）|*.*", "書き戻す索引データファイルを指定", 0)
 		If GetFile = "" Then 

@@ -13,7 +13,7 @@ Partial Friend Class frmMain
 #Disable Warning BC42107 ' 関数からの値が返されない可能性があります
 #Disable Warning BC42105 ' 関数から値が返されない可能性があります
 #Disable Warning BC42107 ' 関数からの値が返されない可能性があります
-    Private Sub SSTab_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SSTab_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles SSTab.SelectedIndexChanged
 #Enable Warning BC42107 ' 関数からの値が返されない可能性があります
 #Enable Warning BC42105 ' 関数から値が返されない可能性があります
 #Enable Warning BC42107 ' 関数からの値が返されない可能性があります
@@ -66,7 +66,7 @@ Partial Friend Class frmMain
 #End Region
 #Region "入力タブ・コントロール"
     '追加
-    Private Sub _B2FileAdd_0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub _B2FileAdd_0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B2FileAdd0.Click
         Dim OpenFileDialog As New System.Windows.Forms.OpenFileDialog
         Dim filename() As String
         Dim i, j As Integer
@@ -121,7 +121,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
     '追加
-    Private Sub B2FileAdd_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub B2FileAdd_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B2FileAdd2.Click
         Dim OpenFileDialog As New System.Windows.Forms.OpenFileDialog
         Dim filename() As String
         Dim i, j As Integer
@@ -171,7 +171,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
     '削除
-    Private Sub B2FileDel_0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub B2FileDel_0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B2FileDel0.Click
         Dim i As Integer
 
         Try
@@ -200,7 +200,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
     '削除
-    Private Sub B2FileDel2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub B2FileDel2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B2FileDel2.Click
         Dim i As Integer
 
         Try
@@ -221,7 +221,7 @@ Partial Friend Class frmMain
         End Try
     End Sub
     '変更
-    Private Sub B2FileEdit2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub B2FileEdit2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B2FileEdit2.Click
         Dim InputBoxVar As String
         Dim i As Short
 
@@ -254,7 +254,7 @@ Partial Friend Class frmMain
         P3_BackFileList.Items.Item(P3_BackFileList.SelectedIndex) = InputBoxVar
     End Sub
     '変更
-    Private Sub B2FileEdit0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub B2FileEdit0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B2FileEdit0.Click
         Dim InputBoxVar As String
         Dim i As Short
 

@@ -630,7 +630,7 @@ Partial Friend Class frmMain
             ProofEdit.Enabled = False
         End If
     End Sub
-    Private Sub frmMain_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmMain_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
         Dim pTextResize As Integer
         ' Each extra pixel beyond a width of 550 is split in thirds between the three text boxes.

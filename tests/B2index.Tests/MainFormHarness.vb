@@ -1,0 +1,137 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' frmMain を起動処理の後半（F_CheckSecurity と F_CheckAppliFile より後）まで進めて表示する共通部品。
+''' frmMain_Load は F_CheckSecurity で End するので外してから表示し、その後の手順を同じ順に行う。
+''' frmMain_Closing も End で終わるので外す。フォームは Close せず F_CloseMain（Dispose）で片付ける。
+''' 作業フォルダ（WorkDir）を g_MYBasePath にし、テスト出力フォルダの Table をそこへ写す。
+''' 環境設定ファイル（g_KankyoSetFile）もそこにできる。
+''' </summary>
+Friend Module MainFormHarness
+
+    Public WorkDir As String
+    ''' <summary>起動手順の間に出たメッセージボックスの本文（OK で閉じた）。</summary>
+    Public StartMessages As New List(Of String)
+
+    Public Function F_StartMain() As frmMain
+        WorkDir = Path.Combine(Path.GetTempPath(), "b2i_main_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(WorkDir)
+        Dim tableDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Table")
+        If Directory.Exists(tableDir) Then
+            F_CopyDir(tableDir, Path.Combine(WorkDir, "Table"))
+        End If
+
+        Dim frm As New frmMain
+        F_Unhook(frm, "Load", "frmMain_Load")
+        F_Unhook(frm, "Closing", "frmMain_Closing")
+
+        StartMessages = F_AnswerMessages(
+            Sub()
+                ' frmMain_Load の前半のうち、後の手順が読むもの
+                g_MYBasePath = WorkDir & Path.DirectorySeparatorChar
+                g_TABLEfolderName = "Table"
+                F_FNAMESet()
+                ' frmMain_Load の F_CheckAppliFile より後
+                SheetNameSet()
+                F_INISet()
+                frm.F_DefaultSet()
+                g_MenuUsedFileList.Clear()
+                For Each usedFile As String In {Global.B2index.My.MySettings.Default.MenuUsedFile1, Global.B2index.My.MySettings.Default.MenuUsedFile2,
+                                                  Global.B2index.My.MySettings.Default.MenuUsedFile3, Global.B2index.My.MySettings.Default.MenuUsedFile4,
+                                                  Global.B2index.My.MySettings.Default.MenuUsedFile5}
+                    If usedFile <> "" Then g_MenuUsedFileList.Add(usedFile)
+                Next
+                GetType(frmMain).GetMethod("F_ViewMenu", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm, Nothing)
+                If ExcelCheck() = False Then
+                    frm.InFileEditBut.Enabled = False
+                End If
+                F_TempFileDelete(True)
+                F_LoadTable()
+                If F_ExistFile(g_KankyoSetFile, True) = False Then
+                    F_WriteIniFileValue(g_KankyoSetFile, "EXCEL", "SORTMODE", "True", False)
+                End If
+                Dim tempCsvDir As String = ""
+                F_GetTempFolder(g_DefaultTempPath, tempCsvDir)
+                F_DeleteDirectory(tempCsvDir)
+                F_MakeFolder(tempCsvDir)
+                frm.Show()
+                Application.DoEvents()
+            End Sub, DialogResult.OK)
+        Return frm
+    End Function
+
+    Public Sub F_CloseMain(ByVal frm As frmMain)
+        frm.Hide()
+        frm.Dispose()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' Act の間に開いたモーダル画面（メッセージボックス、ダイアログ）を、開くたびに OnDialog に渡す（WinForms Timer）。
+    ''' OnDialog は答えて閉じること。
+    ''' </summary>
+    Public Sub F_RunWithDialogs(ByVal Act As Action, ByVal OnDialog As Action(Of Form))
+        Dim done As New HashSet(Of Form)
+        Dim tm As New Timer With {.Interval = 50}
+        AddHandler tm.Tick,
+            Sub()
+                Dim forms As New List(Of Form)
+                For Each f As Form In Application.OpenForms
+                    forms.Add(f)
+                Next
+                For Each f As Form In forms
+                    If f.Modal AndAlso f.Visible AndAlso Not done.Contains(f) Then
+                        done.Add(f)
+                        OnDialog(f)
+                    End If
+                Next
+            End Sub
+        tm.Start()
+        Try
+            Act()
+        Finally
+            tm.Stop()
+            tm.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Act の間に出たメッセージボックスに Answer で答えて閉じ、その本文を返す。
+    ''' </summary>
+    Public Function F_AnswerMessages(ByVal Act As Action, ByVal Answer As DialogResult) As List(Of String)
+        Dim texts As New List(Of String)
+        F_RunWithDialogs(Act,
+            Sub(f)
+                If F_IsMessageBox(f) Then
+                    texts.Add(F_MessageText(f))
+                    f.DialogResult = Answer
+                    f.Close()
+                End If
+            End Sub)
+        Return texts
+    End Function
+
+    Public Function F_IsMessageBox(ByVal f As Form) As Boolean
+        Return f.GetType().FullName = "System.Windows.Forms.MessageBox+MessageBoxForm"
+    End Function
+
+    ''' <summary>Mono のメッセージボックスの本文。</summary>
+    Public Function F_MessageText(ByVal f As Form) As String
+        Return CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f))
+    End Function
+
+    Private Sub F_Unhook(ByVal frm As frmMain, ByVal EventName As String, ByVal HandlerName As String)
+        Dim ev As EventInfo = GetType(Form).GetEvent(EventName)
+        Dim handler As MethodInfo = GetType(frmMain).GetMethod(HandlerName, BindingFlags.Instance Or BindingFlags.NonPublic)
+        ev.RemoveEventHandler(frm, [Delegate].CreateDelegate(ev.EventHandlerType, frm, handler))
+    End Sub
+
+    Public Sub F_CopyDir(ByVal FromDir As String, ByVal ToDir As String)
+        Directory.CreateDirectory(ToDir)
+        For Each f As String In Directory.GetFiles(FromDir)
+            File.Copy(f, Path.Combine(ToDir, Path.GetFileName(f)), True)
+        Next
+    End Sub
+
+End Module
