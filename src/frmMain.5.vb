@@ -92,7 +92,7 @@ Partial Friend Class frmMain
             ''---------------------------------------------------------------
             '' ログファイル出力　終了
             ''---------------------------------------------------------------
-            If strList.Count > 0 Then strTest = strList.Item(0)
+            strTest = strList.Item(0)
             For i = 1 To strList.Count - 1
                 strTest = strTest & vbCrLf & strList(i)
             Next

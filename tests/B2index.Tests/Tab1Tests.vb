@@ -141,9 +141,45 @@ Public Class Tab1Tests
             Assert.True(tagError)
             Assert.Contains("開始タグ数(2個)", msg)
             Assert.Contains(p.P1_InFileList(1), msg)
+            ' 詳細（F_OpenTextEditor で開く報告）：ずれた行
+            Assert.Contains("3行目=開始タグ(2個) と 終了タグ(1個) の個数が異なっています。", File.ReadAllText(Path.Combine(d, "TagCount.txt")))
         Finally
             g_MYBasePath = saveBase
             g_SAKUIDTable = saveTable
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' 実行ボタン（RunBut0）：前の出力ファイルがあれば削除の確認に「はい」で消して抽出し、
+    ''' ログ「ログファイル_1索引抽出.log」が実行を残す。
+    ''' </summary>
+    <Fact>
+    Public Sub RunBut0_OverAnOldOutput_AsksThenExtracts_AndLogs()
+        Dim frm As frmMain = F_StartMain()
+        Try
+            Dim p As IndexDialogPara = NewPara(WorkDir, False, False)
+            For i As Integer = 0 To 1
+                frm.P1_InFileList.Items.Add(p.P1_InFileList(i))
+                frm.P1_IDFileList.Items.Add(p.P1_IDFileList(i))
+                frm.P1_MarkerFileList.Items.Add(p.P1_MarkerFileList(i))
+            Next
+            frm.P1_IDUSECheck.Checked = False
+            frm.P1_MarkerUSECheck.Checked = False
+            frm.P1_outFileNameText.Text = p.P1_outFileNameText
+            File.WriteAllText(p.P1_outFileNameText, "前の出力")
+
+            Dim messages As List(Of String) = F_AnswerMessages(Sub() frm.RunBut0.PerformClick(), System.Windows.Forms.DialogResult.Yes)
+
+            Assert.Contains("以下のファイルを削除してよろしいですか？", messages(0))
+            Assert.Contains("処理が終了しました。", messages(messages.Count - 1))
+            Assert.Equal(3, File.ReadAllLines(p.P1_outFileNameText, Encoding.Default).Length)
+            Dim temp As String = ""
+            F_GetTempFolder(g_DefaultTempPath, temp)
+            Dim log As String = File.ReadAllText(temp & "ログファイル_1索引抽出.log")
+            Assert.Contains("1" & vbTab & "索引抽出処理" & vbTab & "□処理開始", log)
+            Assert.Contains("索引抽出処理" & vbTab & "□処理終了", log)
+        Finally
+            F_CloseMain(frm)
         End Try
     End Sub
 

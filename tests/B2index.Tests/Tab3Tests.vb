@@ -80,80 +80,78 @@ Public Class Tab3Tests
     End Sub
 
     ''' <summary>
-    ''' 一括実行（mbatrun）：３タブとも印を付けると、tab 1 の入力だけから３タブの出力が全てできる。
-    ''' frmMain の初期化（InitializeComponent, resx）、設定の読み込み（F_SetArrayList）、tab 2 の
-    ''' Run2/Run3 とテーブル読み込み（F_FNAMESet, F_LoadTable）はほかの作業分なので、マージ後に通る。
+    ''' 実行ボタン（RunBut2）：書戻しファイルができ、終わりのメッセージに並び、
+    ''' ログ「ログファイル_3本文書き戻し.log」が実行を残す。
+    ''' </summary>
+    <Fact>
+    Public Sub RunBut2_WritesBack_ReportsTheFiles_AndLogs()
+        Dim frm As frmMain = F_StartMain()
+        Try
+            Dim p As IndexDialogPara = Extracted(WorkDir)
+            frm.SSTab.SelectedIndex = 2
+            frm.P3_infoFileNameText.Text = p.P3_infoFileNameText
+            For i As Integer = 0 To 1
+                frm.P3_IDFileList.Items.Add(p.P3_IDFileList(i))
+                frm.P3_BackFileList.Items.Add(p.P3_BackFileList(i))
+            Next
+
+            Dim messages As List(Of String) = F_AnswerMessages(Sub() frm.RunBut2.PerformClick(), System.Windows.Forms.DialogResult.OK)
+
+            Assert.Contains("処理が終了しました。", messages(messages.Count - 1))
+            For i As Integer = 0 To 1
+                Assert.True(F_ExistFile(p.P3_BackFileList(i), True))
+                Assert.Contains(p.P3_BackFileList(i), messages(messages.Count - 1))
+            Next
+            Dim temp As String = ""
+            F_GetTempFolder(g_DefaultTempPath, temp)
+            Assert.Contains("本文書き戻し処理" & vbTab & "□処理終了", File.ReadAllText(temp & "ログファイル_3本文書き戻し.log"))
+        Finally
+            F_CloseMain(frm)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' 一括実行（mbatrun）：３タブとも印を付けると、tab 1 の入力だけから３タブの出力が全てでき、
+    ''' 作られたファイルが終わりのメッセージに並ぶ。
     ''' </summary>
     <Fact>
     Public Sub Batch_AllThreeTabs_MakeEveryOutputFromTheTab1InputsAlone()
-        Dim d As String = Tab1Tests.NewDir()
-        Dim p As IndexDialogPara = Tab1Tests.NewPara(d, True, True)
-        Dim saveBase As String = g_MYBasePath
-        ' 終了時などのメッセージを閉じる
-        Dim closer As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler closer.Tick,
-            Sub()
-                Dim open As New List(Of System.Windows.Forms.Form)
-                For Each frm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
-                    open.Add(frm)
-                Next
-                For Each frm As System.Windows.Forms.Form In open
-                    If frm.GetType().FullName.Contains("MessageBox") Then
-                        frm.DialogResult = System.Windows.Forms.DialogResult.OK
-                        frm.Close()
-                    End If
-                Next
-            End Sub
+        Dim frm As frmMain = F_StartMain()
         Try
-            g_MYBasePath = d & Path.DirectorySeparatorChar
-            Dim table As String = Path.Combine(d, g_TABLEfolderName)
-            Directory.CreateDirectory(table)
-            F_FNAMESet()
-            g_SAKUIDTable = Path.Combine(table, "索引IDテーブル.txt")
-            g_KASHIRATable = Path.Combine(table, "頭文字テーブル.txt")
-            g_SAKULAYOUTTable = Path.Combine(table, "索引ID書式テーブル.txt")
-            g_NUMBERTable = Path.Combine(table, "画数順テーブル.txt")
-            g_GAIJITable = Path.Combine(table, "外字ソートテーブル.txt")
-            File.WriteAllText(g_SAKUIDTable, "大" & vbTab & "1" & vbCrLf & "中" & vbTab & "2" & vbCrLf, Encoding.Default)
-            File.WriteAllText(g_KASHIRATable, "さ" & vbTab & "さ" & vbCrLf & "う" & vbTab & "う" & vbCrLf & "は" & vbTab & "は" & vbCrLf, Encoding.Default)
-            File.WriteAllText(g_SAKULAYOUTTable, "【索引ID】" & vbCrLf & "【頭文字】" & vbCrLf & "【印刷】【ノンブル】" & vbCrLf, Encoding.Default)
-            File.WriteAllText(g_NUMBERTable, "", Encoding.Default)
-            File.WriteAllText(g_GAIJITable, "", Encoding.Default)
-            F_LoadTable()
+            Dim p As IndexDialogPara = Tab1Tests.NewPara(WorkDir, True, True)
+            For i As Integer = 0 To 1
+                frm.P1_InFileList.Items.Add(p.P1_InFileList(i))
+                frm.P1_IDFileList.Items.Add(p.P1_IDFileList(i))
+                frm.P1_MarkerFileList.Items.Add(p.P1_MarkerFileList(i))
+            Next
+            frm.P1_IDUSECheck.Checked = True
+            frm.P1_MarkerUSECheck.Checked = True
+            frm.P1_outFileNameText.Text = p.P1_outFileNameText
+            ' タブを開くと tab 1 の名前が引き継がれる
+            frm.SSTab.SelectedIndex = 1
+            frm.SSTab.SelectedIndex = 2
+            frm.mtab1.Checked = True
+            frm.mtab2.Checked = True
+            frm.mtab3.Checked = True
 
-            Using f As New frmMain
-                f.F_DefaultSet()
-                For i As Integer = 0 To 1
-                    f.P1_InFileList.Items.Add(p.P1_InFileList(i))
-                    f.P1_IDFileList.Items.Add(p.P1_IDFileList(i))
-                    f.P1_MarkerFileList.Items.Add(p.P1_MarkerFileList(i))
-                    f.P3_IDFileList.Items.Add(p.P1_IDFileList(i))
-                    f.P3_BackFileList.Items.Add(F_SetFileNameAdd(p.P1_IDFileList(i), "_書戻"))
+            Dim messages As List(Of String) = F_AnswerMessages(Sub() frm.mbatrun_Click(frm, EventArgs.Empty), System.Windows.Forms.DialogResult.OK)
+
+            Dim made As New List(Of String) From {p.P1_outFileNameText, frm.P2_outFileNameText.Text}
+            For Each list As System.Windows.Forms.ListBox In {frm.P1_IDFileList, frm.P1_MarkerFileList, frm.P3_BackFileList}
+                For Each f As String In list.Items
+                    made.Add(f)
                 Next
-                f.P1_IDUSECheck.Checked = True
-                f.P1_MarkerUSECheck.Checked = True
-                f.P1_outFileNameText.Text = p.P1_outFileNameText
-                f.P2_inFileNameText.Text = p.P1_outFileNameText
-                f.P2_outFileNameText.Text = Path.Combine(d, "索引データ.txt")
-                f.P3_infoFileNameText.Text = p.P1_outFileNameText
-                f.mtab1.Checked = True
-                f.mtab2.Checked = True
-                f.mtab3.Checked = True
-
-                closer.Start()
-                f.mbatrun_Click(f, EventArgs.Empty)
-                closer.Stop()
-
-                For Each made As String In {p.P1_outFileNameText, p.P1_IDFileList(0), p.P1_IDFileList(1), p.P1_MarkerFileList(0),
-                                            p.P1_MarkerFileList(1), f.P2_outFileNameText.Text, f.P3_BackFileList.Items(0), f.P3_BackFileList.Items(1)}
-                    Assert.True(F_ExistFile(made, True), made)
-                Next
-                ' 編集なしの書戻しは元の索引タグ（id なし）
-                Assert.Contains("<C 索引=""中"" よみ=""うめ"" 関係=1 ノンブル=Y>早春<C /索引>", File.ReadAllText(f.P3_BackFileList.Items(0)))
-            End Using
+            Next
+            Assert.Equal(8, made.Count)
+            Assert.Contains("以下のファイルが作成されました。", messages(messages.Count - 1))
+            For Each f As String In made
+                Assert.True(F_ExistFile(f, True), f)
+                Assert.Contains(f, messages(messages.Count - 1))
+            Next
+            ' 編集なしの書戻しは元の索引タグ（id なし）
+            Assert.Contains("<C 索引=""中"" よみ=""うめ"" 関係=1 ノンブル=Y>早春<C /索引>", File.ReadAllText(frm.P3_BackFileList.Items(0)))
         Finally
-            closer.Dispose()
-            g_MYBasePath = saveBase
+            F_CloseMain(frm)
         End Try
     End Sub
 
