@@ -101,6 +101,9 @@ Partial Module mdlAddCom
                     Else
                         intPt2 = InStr(1, strPrint, DojyoEnd, CompareMethod.Binary)
                     End If
+                    '開始文字・終了文字が空のとき（InStr は空文字列に開始位置を返す）は、先頭から・末尾までの範囲にする
+                    If DojyoEnd = "" Then intPt2 = 0
+                    If DojyoStart = "" And intPt2 = 0 Then intPt1 = 0
 
                 Catch ex As Exception
                     ErrMessage = "同上処理の開始位置と終了位置の設定でエラーが発生しました。"

@@ -62,7 +62,8 @@ Module mdlIndexData
                 IndexRow("キー") = OneIndex.Key
                 IndexRow("印刷") = OneIndex.Print
                 IndexRow("関係") = OneIndex.Kankei
-                IndexRow("ノンブル不使用") = (LCase(OneIndex.NumbleUse) = "y")
+                'P2_NumbleUseCheck（ノンブルを出力しない）のときは全ての行をノンブル不使用にする
+                IndexRow("ノンブル不使用") = (LCase(OneIndex.NumbleUse) = "y") Or Para.P2_NumbleUseCheck
                 IndexRow("分類") = OneIndex.Bunrui
                 IndexRow("id") = OneIndex.id
                 IndexRow("索引対象") = OneIndex.SakuinTaisho
@@ -157,8 +158,8 @@ Module mdlIndexData
             If F_NumbleKako_Matome(WorkDataTable, NumbleKakoDataTable, SameColList) = False Then
                 Return F_IndexDataError("ノンブルの同一項目まとめ処理時にエラーが発生しました。", Msg, LogFile, LogNo)
             End If
-            'ノンブル不使用（P2_NumbleUseCheck：１つでも不使用ならその項目のノンブルを全て出さない）
-            If F_NumbleKako_NumbleUse2(NumbleKakoDataTable, IIf(Para.P2_NumbleUseCheck, 2, 1)) = False Then
+            'ノンブル不使用の行のノンブルを除く
+            If F_NumbleKako_NumbleUse2(NumbleKakoDataTable, 1) = False Then
                 Return F_IndexDataError("ノンブル不使用のノンブル削除処理でエラーが発生しました。", Msg, LogFile, LogNo)
             End If
             Prog.PROGRESSset()

@@ -1,8 +1,11 @@
 Imports System.Text
 Imports System.Linq
+Imports System.Reflection
+Imports System.Windows.Forms
 
 ''' <summary>
-''' タブ２「索引データ生成」（Run2_Compile + Run3_Compile）、索引情報ファイルのチェック、Excel編集用ファイル。
+''' タブ２「索引データ生成」：主画面から入力・出力の選択、オプション、Excelで編集、実行（索引情報ファイルのチェック、
+''' Run2_Compile + Run3_Compile）と、並べ替え・ノンブル加工・同上の規則。
 ''' 並べ替え（F_KakoDefSortKey2）と書式チェックの報告（WritePrivateProfileString）は
 ''' stubs の libCodeConvert.so / libkernel32.so がテストの出力フォルダにあるときに動く。
 ''' </summary>
@@ -111,6 +114,18 @@ Public Class Tab2Tests
         lines = RunTab2(p)
         Assert.Contains("山" & vbTab & "上3-1,上4-1,上5-1,下9-2", lines)
         Assert.Contains("木" & vbTab & "上3-2,下10-1", lines)
+        '連続時の先頭番号に付加する：同じ付加文字列のノンブルが続くときは先頭にだけ付ける
+        p.P2_NumText = "上%N／下%N"
+        p.P2_DarcyAddCheck = True
+        Assert.Contains("山" & vbTab & "上3,4,5,下9", RunTab2(p))
+        p.P2_DarcyAddCheck = False
+
+        'ノンブルを出力しない
+        p.P2_NumbleUseCheck = True
+        lines = RunTab2(p)
+        Assert.Contains("山", lines)
+        Assert.DoesNotContain(lines, Function(l) l.Contains(vbTab))
+        p.P2_NumbleUseCheck = False
 
         '同上：範囲の文字で囲んだ部分が直前の見出しと同じなら同上マーク、違えば見出しの行を足す
         p.P2_NumAddCheck = False
@@ -118,6 +133,12 @@ Public Class Tab2Tests
         lines = RunTab2(p)
         Assert.Contains("東京" & vbTab & "6", lines)
         Assert.Contains("―都" & vbTab & "9", lines)
+        '終了文字だけ：先頭から終了文字までが範囲、終了文字の無い見出しはそのまま
+        p.P2_SameRangeStartText = ""
+        lines = RunTab2(p)
+        Assert.Contains("―都" & vbTab & "9", lines)
+        Assert.Contains("山" & vbTab & "3,4,5,9", lines)
+        p.P2_SameRangeStartText = "〔"
         p.P2_SortKeyComb = g_SortName(3)
         lines = RunTab2(p)
         Assert.Equal("―都" & vbTab & "9", lines(Array.IndexOf(lines, "東京") + 1))
@@ -131,33 +152,187 @@ Public Class Tab2Tests
         g_gblnCancelFlag = False
     End Sub
 
-    <Fact>
-    Public Sub CheckSakuinFile_RowBreakingTheRules_GivesReport()
-        Dim d As String = NewDirWithInfo()
-        Dim info As String = Path.Combine(d, "info.txt")
-        Dim report As String = Path.Combine(d, "check.txt")
-        Dim prog As New frmProgress
-        Try
-            Assert.True(F_CheckSakuinFile(info, report, prog))
+    '----- 主画面（frmMain）のタブ２のジョブ -----
 
-            File.AppendAllText(info, "大|やま||山|x|N|ちめい|2_7|山|14|1|N|N".Replace("|", vbTab) & vbCrLf, Encoding.Default)
-            Assert.False(F_CheckSakuinFile(info, report, prog))
-            Assert.Contains("15行目の「関係」", File.ReadAllText(report))
+    ''' <summary>起動した主画面をタブ２にし、作業フォルダに索引情報ファイル info.txt を置く。</summary>
+    Private Shared Function StartTab2(ByRef Info As String) As frmMain
+        Dim frm As frmMain = F_StartMain()
+        Info = Path.Combine(WorkDir, "info.txt")
+        File.WriteAllText(Info, Join(InfoRows, vbCrLf).Replace("|", vbTab) & vbCrLf, Encoding.Default)
+        frm.SSTab.SelectedIndex = 1
+        Return frm
+    End Function
+
+    ''' <summary>ファイル選択ダイアログ（Mono）のファイル名欄に FileName を入れて「開く／保存」を押す。</summary>
+    Private Shared Sub AnswerFileDialog(ByVal Dialog As FileDialog, ByVal FileName As String)
+        Dim field As Func(Of String, Object) = Function(n) GetType(FileDialog).GetField(n, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Dialog)
+        DirectCast(field("fileNameComboBox"), ComboBox).Text = FileName
+        DirectCast(field("openSaveButton"), Button).PerformClick()
+    End Sub
+
+    ''' <summary>開いたファイルの記録（stubs/opener.sh が STUB_OPEN_LOG に書き足す）の１行目を、書かれるまで待って返す。</summary>
+    Private Shared Function WaitOpened(ByVal LogFile As String) As String
+        For i As Integer = 1 To 100
+            If File.Exists(LogFile) AndAlso File.ReadAllText(LogFile) <> "" Then Return File.ReadAllLines(LogFile)(0)
+            System.Threading.Thread.Sleep(100)
+        Next
+        Return ""
+    End Function
+
+    <Fact>
+    Public Sub Tab2Job_ChooseInput_OutputNameFollowsTheMode_WhichSetsTheSortKeys_ChooseOutput()
+        Dim info As String = ""
+        Dim frm As frmMain = StartTab2(info)
+        Try
+            Dim titles As New List(Of String)
+            F_RunWithDialogs(Sub() frm.InputBut1.PerformClick(), Sub(f)
+                                                                     titles.Add(f.Text)
+                                                                     AnswerFileDialog(frm.OpenFileDialog, info)
+                                                                 End Sub)
+            Assert.Equal(info, frm.P2_inFileNameText.Text)
+            Assert.Equal(F_SetFileNameAdd(info, "_索引"), frm.P2_outFileNameText.Text)
+
+            frm.P2_BunruiComb.SelectedIndex = 1
+            Assert.Equal(F_SetFileNameAdd(info, "_分類"), frm.P2_outFileNameText.Text)
+            Assert.Equal(New String() {g_SortName(1), g_SortName(2), g_SortName(5), g_SortName(3)}, frm.P2_SortKeyComb.Items.Cast(Of String)().ToArray())
+            Assert.Equal(g_SortName(1), frm.P2_SortKeyComb.Text)
+
+            '選んだ出力ファイル名は生成基準を変えても残る
+            Dim outFile As String = Path.Combine(WorkDir, "索引データ.txt")
+            F_RunWithDialogs(Sub() frm.SaveBut1.PerformClick(), Sub(f)
+                                                                    titles.Add(f.Text)
+                                                                    AnswerFileDialog(frm.SaveFileDialog, outFile)
+                                                                End Sub)
+            frm.P2_BunruiComb.SelectedIndex = 0
+            Assert.Equal(outFile, frm.P2_outFileNameText.Text)
+            Assert.Equal(g_SortName(4), frm.P2_SortKeyComb.Text)
+            Assert.Equal(New String() {"索引情報ファイルを指定", "索引データ生成の出力ファイルを指定"}, titles.ToArray())
         Finally
-            prog.Dispose()
+            F_CloseMain(frm)
         End Try
     End Sub
 
     <Fact>
-    Public Sub ImportFileEdit_WritesTabTextWithTitleForExcel()
-        Dim d As String = NewDirWithInfo()
-        g_IMFileName = Path.Combine(d, "B2indexTemp", "B2indexIM.txt")
-        g_ExcelFile = Path.Combine(d, "B2indexTemp", "B2indexExcel.xls")
+    Public Sub Tab2Job_Options_EnableTheirBoxes_AndUpdateThePreviews()
+        Dim info As String = ""
+        Dim frm As frmMain = StartTab2(info)
+        Try
+            frm.P2_KugiriText.Text = "、"
+            frm.P2_DarcyText.Text = "～"
+            frm.P2_SPLITText.Text = "|"
+            Assert.Equal("(1、2、3)", frm.KugiriLabel.Text)
+            Assert.Equal("(1、2、3、4、5　→　1～5)", frm.DarcyLabel.Text)
+            Assert.Contains("（上%N-%D|中%N-%D|下%N-%D)", frm.NumLabel1.Text)
 
-        Assert.True(F_ImportFileEdit(Path.Combine(d, "info.txt")))
-        Dim lines() As String = File.ReadAllLines(g_ExcelFile, Encoding.Unicode)
-        Assert.Equal(Join(g_IndexInfoTitleV322, vbTab), lines(0))
-        Assert.Equal(InfoRows.Select(Function(r) r.Replace("|", vbTab)).ToArray(), lines.Skip(1).ToArray())
+            For Each isOn As Boolean In {True, False}
+                frm.P2_SameCheck.Checked = isOn
+                frm.P2_NumAddCheck.Checked = isOn
+                frm.P2_DarcyCheck.Checked = isOn
+                For Each box As Control In New Control() {frm.P2_SameMarkText, frm.P2_SameRangeStartText, frm.P2_SameRangeEndText,
+                                                          frm.P2_NumText, frm.P2_SPLITText, frm.P2_DarcyAddCheck, frm.P2_DarcyText}
+                    Assert.True(box.Enabled = isOn, box.Name)
+                    If TypeOf box Is TextBox Then Assert.Equal(g_BackColor(If(isOn, 1, 0)), box.BackColor)
+                Next
+            Next
+        Finally
+            F_CloseMain(frm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Tab2Job_EditInExcel_OpensTheTabTextImportFileEditWrote()
+        Dim info As String = ""
+        Dim frm As frmMain = StartTab2(info)
+        Dim log As String = Path.Combine(WorkDir, "opened.log")
+        Environment.SetEnvironmentVariable("STUB_OPEN_LOG", log)
+        Try
+            'Excel（Excel.Application の代わり）があるので押せる
+            Assert.True(frm.InFileEditBut.Enabled)
+            Assert.Equal({"入力ファイルが指定されていないため、編集できません。"}, F_AnswerMessages(Sub() frm.InFileEditBut.PerformClick(), DialogResult.OK))
+
+            frm.P2_inFileNameText.Text = info
+            Assert.Empty(F_AnswerMessages(Sub() frm.InFileEditBut.PerformClick(), DialogResult.OK))
+            Assert.Equal(g_ExcelFile.Replace("\", "/"), WaitOpened(log))
+            Dim lines() As String = File.ReadAllLines(g_ExcelFile, Encoding.Unicode)
+            Assert.Equal(Join(g_IndexInfoTitleV322, vbTab), lines(0))
+            Assert.Equal(InfoRows.Select(Function(r) r.Replace("|", vbTab)).ToArray(), lines.Skip(1).ToArray())
+        Finally
+            Environment.SetEnvironmentVariable("STUB_OPEN_LOG", Nothing)
+            F_CloseMain(frm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Tab2Job_Run_ChecksSettings_AsksBeforeReplacingTheOutput_WritesIndexDataAndLog()
+        Dim info As String = ""
+        Dim frm As frmMain = StartTab2(info)
+        Dim tempDir As String = ""
+        F_GetTempFolder(g_DefaultTempPath, tempDir)
+        Dim logFile As String = tempDir & "ログファイル_2索引データ生成.log"
+        Dim progress As New List(Of String)
+        Dim tm As New Timer With {.Interval = 20}
+        AddHandler tm.Tick, Sub() progress.AddRange(Application.OpenForms.OfType(Of frmProgress)().Select(Function(f) f.Lbl_Caption.Text))
+        g_MakeIndexErrCheck = True
+        Try
+            frm.P2_inFileNameText.Text = info
+            Dim outFile As String = frm.P2_outFileNameText.Text
+            frm.P2_NumAddCheck.Checked = True
+            frm.P2_NumText.Text = "上%N／下"
+            Dim msgs As List(Of String) = F_AnswerMessages(Sub() frm.RunBut1.PerformClick(), DialogResult.OK)
+            Assert.Contains("必ず、ノンブル番号""%N""を設定してください。", Assert.Single(msgs))
+            Assert.False(File.Exists(outFile))
+
+            '既にある出力ファイル：「はい」で消して作り直す
+            frm.P2_NumText.Text = "上%N／下%N"
+            File.WriteAllText(outFile, "前の索引データ")
+            tm.Start()
+            msgs = F_AnswerMessages(Sub() frm.RunBut1.PerformClick(), DialogResult.Yes)
+            tm.Stop()
+            Assert.Equal(2, msgs.Count)
+            Assert.Contains(outFile, msgs(0))
+            Assert.Equal("処理が終了しました。" & vbCrLf & vbCrLf & outFile, msgs(1))
+            Assert.Contains("[２．索引データ生成]　処理中", progress)
+            Assert.True(frm.Enabled)
+            Assert.Contains("山" & vbTab & "上3,上4,上5,下9", File.ReadAllLines(outFile))
+            Dim logText As String = File.ReadAllText(logFile)
+            Assert.Contains("□処理開始", logText)
+            Assert.Contains("○索引情報ファイルの書式に問題はありませんでした。", logText)
+            Assert.Contains("○索引データ「" & outFile & "」を出力しました。", logText)
+
+            '「いいえ」で何もしない
+            File.WriteAllText(outFile, "前の索引データ")
+            Assert.Single(F_AnswerMessages(Sub() frm.RunBut1.PerformClick(), DialogResult.No))
+            Assert.Equal("前の索引データ", File.ReadAllText(outFile))
+        Finally
+            tm.Dispose()
+            g_MakeIndexErrCheck = False
+            F_CloseMain(frm)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Tab2Job_Run_WithIndexFileCheck_RowBreakingTheRules_OpensTheReportInsteadOfRunning()
+        Dim info As String = ""
+        Dim frm As frmMain = StartTab2(info)
+        Dim log As String = Path.Combine(WorkDir, "opened.log")
+        Dim envPath As String = Environment.GetEnvironmentVariable("PATH")
+        'テキストエディタ（notepad.exe の代わり）はテストの出力フォルダにある
+        Environment.SetEnvironmentVariable("PATH", AppDomain.CurrentDomain.BaseDirectory & Path.PathSeparator & envPath)
+        Environment.SetEnvironmentVariable("STUB_OPEN_LOG", log)
+        g_MakeIndexErrCheck = True
+        Try
+            File.AppendAllText(info, "大|やま||山|x|N|ちめい|2_7|山|14|1|N|N".Replace("|", vbTab) & vbCrLf, Encoding.Default)
+            frm.P2_inFileNameText.Text = info
+
+            Assert.Contains("索引情報ファイルの書式に問題がある可能性があります。", Assert.Single(F_AnswerMessages(Sub() frm.RunBut1.PerformClick(), DialogResult.Yes)))
+            Assert.Contains("15行目の「関係」", File.ReadAllText(WaitOpened(log)))
+            Assert.False(File.Exists(frm.P2_outFileNameText.Text))
+        Finally
+            g_MakeIndexErrCheck = False
+            Environment.SetEnvironmentVariable("STUB_OPEN_LOG", Nothing)
+            Environment.SetEnvironmentVariable("PATH", envPath)
+            F_CloseMain(frm)
+        End Try
     End Sub
 
 End Class
