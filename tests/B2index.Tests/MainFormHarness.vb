@@ -112,6 +112,46 @@ Friend Module MainFormHarness
         Return texts
     End Function
 
+    ''' <summary>
+    ''' Act の間に開いた画面に順に答え、出た内容を返す。メッセージボックスは本文を返して OK で閉じる。
+    ''' ファイルダイアログ（Mono では CommonDialog+DialogForm）はタイトルを返し、ファイル名の欄に Answers の次の値
+    ''' （複数なら "a" "b"）を入れて 開く / 保存 を押す。InputBox（Mono では TextBox と OK / Cancel の画面）は
+    ''' 表示された値を返し、Answers の次の値を入れて OK を押す。
+    ''' </summary>
+    Public Function F_AnswerDialogs(ByVal Act As Action, ByVal ParamArray Answers() As String) As List(Of String)
+        Dim shown As New List(Of String)
+        Dim n As Integer = 0
+        F_RunWithDialogs(Act,
+            Sub(f)
+                Dim owner As FieldInfo = f.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic)
+                If F_IsMessageBox(f) Then
+                    shown.Add(F_MessageText(f))
+                    f.DialogResult = DialogResult.OK
+                    f.Close()
+                ElseIf owner IsNot Nothing AndAlso TypeOf owner.GetValue(f) Is FileDialog Then
+                    Dim dlg As FileDialog = DirectCast(owner.GetValue(f), FileDialog)
+                    shown.Add(dlg.Title)
+                    F_FieldOf(dlg, "fileNameComboBox").Text = Answers(n)
+                    n += 1
+                    DirectCast(F_FieldOf(dlg, "openSaveButton"), Button).PerformClick()
+                Else
+                    For Each c As Control In f.Controls
+                        If TypeOf c Is TextBox Then
+                            shown.Add(c.Text)
+                            c.Text = Answers(n)
+                            n += 1
+                        End If
+                    Next
+                    DirectCast(f.AcceptButton, Button).PerformClick()
+                End If
+            End Sub)
+        Return shown
+    End Function
+
+    Private Function F_FieldOf(ByVal dlg As FileDialog, ByVal Name As String) As Control
+        Return DirectCast(GetType(FileDialog).GetField(Name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(dlg), Control)
+    End Function
+
     Public Function F_IsMessageBox(ByVal f As Form) As Boolean
         Return f.GetType().FullName = "System.Windows.Forms.MessageBox+MessageBoxForm"
     End Function
