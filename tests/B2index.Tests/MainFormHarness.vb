@@ -14,7 +14,8 @@ Friend Module MainFormHarness
     ''' <summary>起動手順の間に出たメッセージボックスの本文（OK で閉じた）。</summary>
     Public StartMessages As New List(Of String)
 
-    Public Function F_StartMain() As frmMain
+    ' CommandLineFile：起動時のコマンドライン引数（GetCommandLineArgs()(1)）の設定ファイル
+    Public Function F_StartMain(Optional ByVal CommandLineFile As String = "") As frmMain
         WorkDir = Path.Combine(Path.GetTempPath(), "b2i_main_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(WorkDir)
         Dim tableDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Table")
@@ -45,6 +46,13 @@ Friend Module MainFormHarness
                 GetType(frmMain).GetMethod("F_ViewMenu", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm, Nothing)
                 If ExcelCheck() = False Then
                     frm.InFileEditBut.Enabled = False
+                End If
+                ' frmMain_Load のコマンドラインの設定ファイル読込と同じ手順
+                If CommandLineFile <> "" AndAlso F_ExistFile(CommandLineFile, True) Then
+                    Dim ienc As String = ""
+                    g_INISetName = CommandLineFile
+                    F_INIFileLoad(CommandLineFile, ienc, g_DialogPara)
+                    frm.F_VariableToDialog(g_DialogPara, ienc)
                 End If
                 F_TempFileDelete(True)
                 F_LoadTable()
