@@ -280,15 +280,17 @@ Public Class ClassSetting
         Path = GetSettingPath()
         '現在の設定をデシリアライズする
         'ファイルを開く
-        Dim stream As New System.IO.FileStream(Path, System.IO.FileMode.Open, IO.FileAccess.Read)
+        Dim obj As Object
+        Using stream As New System.IO.FileStream(Path, System.IO.FileMode.Open, IO.FileAccess.Read)
         'BinaryFormatterを作成
         Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
         '設定の型だけを読み込めるようにする
         bf.Binder = New SettingBinder()
         'デシリアライズして読み込む
-        Dim obj As Object = bf.Deserialize(stream)
+        obj = bf.Deserialize(stream)
         '閉じる
         stream.Close()
+        End Using
 
         'Settingのインスタンスに読み込んだ設定をコピーする
         Instance = CType(obj, ClassSetting)
