@@ -30,11 +30,11 @@ Public Class frmBackIndex
             .Columns.Add("パス", 500, HorizontalAlignment.Left)
         End With
 
-        '初期動作
-        Call CB_PageInfo_CheckedChanged(sender, e)
-
         '保存されたデータを入れる
         Call F_LoadGlobalData()
+
+        '初期動作
+        Call CB_PageInfo_CheckedChanged(sender, e)
 
         g_Komeflg = False
 
@@ -279,8 +279,8 @@ Public Class frmBackIndex
         Else
 
             For j = 0 To g_B2iPARAData.Para_Main_Input.InFileList.Count - 1
-                ' Compared as is, so only the exact lowercase "mcd" counts as mcd here.
-                If F_GetFileExtension(g_B2iPARAData.Para_Main_Input.InFileList(j).FileName, False) <> "mcd" Then
+                ' Extensions are lowercased, so "MCD" and "mcd" both count as mcd here.
+                If LCase(F_GetFileExtension(g_B2iPARAData.Para_Main_Input.InFileList(j).FileName, False)) <> LCase("mcd") Then
                     CB_PageInfo.Enabled = True
                     Exit For
                 End If
