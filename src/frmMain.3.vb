@@ -397,8 +397,8 @@ Partial Friend Class frmMain
 	End Sub
 	
 	''' <summary>
-	''' Returns False only when the user chooses Cancel or cancels the Save As dialog. It returns
-	''' True when nothing changed, when the user answers No, or after a save.
+	''' Returns False when the user chooses Cancel, cancels the Save As dialog, or the save fails.
+	''' It returns True when nothing changed, when the user answers No, or after a successful save.
 	''' </summary>
 	Public Function F_SaveKakunin(ByRef ErrMessage As String) As Boolean
 		ErrMessage = "" '戻り値
@@ -420,6 +420,12 @@ Partial Friend Class frmMain
 				' msave_Click leaves g_INISetName at g_NewNameB2i when the Save As dialog is
 				' cancelled, and that is the only sign of the cancel seen here.
 				If g_INISetName = g_NewNameB2i Then 'キャンセルされた場合
+					F_SaveKakunin = False
+					Exit Function
+				End If
+				CheckPara = New IndexDialogPara
+				Call F_DialogToVariable(g_INISetName, CheckPara, ErrMessage)
+				If Not (F_ComparePara(g_DialogPara, CheckPara, ErrMessage)) Then '保存できなかった場合
 					F_SaveKakunin = False
 					Exit Function
 				End If
@@ -478,9 +484,10 @@ Partial Friend Class frmMain
 			End If
 		Else
 			msg = ""
-			' g_DialogPara takes the current dialog values before saving. F_ComparePara later
-			' measures unsaved changes against it.
-			Call F_DialogToVariable(g_INISetName, g_DialogPara, msg)
+			' SavePara takes the current dialog values before saving. g_DialogPara takes them
+			' after a successful save, and F_ComparePara later measures unsaved changes against it.
+			Dim SavePara As New IndexDialogPara
+			Call F_DialogToVariable(g_INISetName, SavePara, msg)
 			
 			' The original is copied to a temp file and then deleted. That delete is the write
 			' test: if it fails, the save stops before anything is written. Copying the temp file
@@ -510,11 +517,12 @@ Partial Friend Class frmMain
 			End If
 			
 			'上書き保存実施
-			If Not (F_INIFileSave(g_INISetName, msg, g_DialogPara)) Then
+			If Not (F_INIFileSave(g_INISetName, msg, SavePara)) Then
 				msg = "設定ファイルを保存できませんでした。" & vbCrLf & "ファイルが書き込み可能か確認してください。"
 				Windows.Forms.MessageBox.Show(msg, g_AppliTitle, MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
 				Exit Sub
 			End If
+			g_DialogPara = SavePara
 			
 			Call F_TitleSet(g_INISetName)
 			
@@ -536,7 +544,8 @@ Partial Friend Class frmMain
 		End If
 		
 		msg = "" '戻り値
-		Call F_DialogToVariable(CheckFile, g_DialogPara, msg)
+		Dim SavePara As New IndexDialogPara
+		Call F_DialogToVariable(CheckFile, SavePara, msg)
 		
 		If F_ExistFile(CheckFile, True) Then
 			'readonly属性を解除し、上書き確認する
@@ -563,7 +572,7 @@ Partial Friend Class frmMain
 		End If
 		
 		'別名で保存
-		If Not (F_INIFileSave(CheckFile, msg, g_DialogPara)) Then
+		If Not (F_INIFileSave(CheckFile, msg, SavePara)) Then
 			msg = "設定ファイルを保存できませんでした。" & vbCrLf & "ファイルが書き込み可能か確認してください。"
 			Windows.Forms.MessageBox.Show(msg, g_AppliTitle, MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
 		Else
@@ -571,6 +580,7 @@ Partial Friend Class frmMain
 			' g_INISetName changes only after a successful save. F_SaveKakunin and msave_Click
 			' both treat an unchanged g_NewNameB2i as a cancelled dialog.
 			g_INISetName = CheckFile
+			g_DialogPara = SavePara
 			Call F_TitleSet(g_INISetName)
 			
 			Call F_UsedFile(g_INISetName) '最近使用したファイル
