@@ -120,6 +120,8 @@ Partial Friend Class frmMain
 
                 Catch ex As Exception
                     strErrMsg = "出力ファイルの削除処理でエラーが発生しました。"
+                    MessageBox.Show(strErrMsg, g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Exit Sub
                 Finally
                     ' The error and end entries are written only when something failed. On success
                     ' the deleted files are logged after the Try instead.
@@ -273,8 +275,6 @@ Partial Friend Class frmMain
                     If F_CheckOutFile(1, DialogPara, outFile2, outFile1, strErrMsg) = False Then
                         logNum = logNum + 1
                         Call F_WriteLogFile(logFile, logMsg, logNum, "▲" & strErrMsg)
-                        logNum = logNum + 1
-                        Call F_WriteLogFile(logFile, logMsg, logNum, "□処理終了")
 
                         strErrMsg = "正常に処理できませんでした。"
                         MessageBox.Show((strErrMsg & vbCrLf & "データに問題がないか確認してください。"), g_AppliTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -701,8 +701,9 @@ Partial Friend Class frmMain
                                 ''//エディタで開く
                                 Call F_OpenTextEditor(DialogPara.P2_outFileNameText)
 
-                                ' Returning here writes the Finally end entry but skips the
-                                ' temp-file deletion that follows End Try.
+                                ' Returning here writes the Finally end entry, so the temp files
+                                ' are deleted here before leaving.
+                                F_TempFileDelete(False)
                                 Me.Enabled = True
                                 Me.Activate()
 
