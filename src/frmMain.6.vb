@@ -189,6 +189,11 @@ Partial Friend Class frmMain
                 Exit Sub
 
             End If
+            If g_gblnCancelFlag = False Then
+                frmProgressBar3.ProBar.Value = frmProgressBar3.ProBar.Maximum
+                frmProgressBar3.Refresh()
+                System.Threading.Thread.Sleep(500)
+            End If
         Catch ex As Exception
             ' Exit Sub inside this Try still runs the Finally block. That block closes the
             ' progress form and re-enables the main form.
@@ -223,8 +228,6 @@ Partial Friend Class frmMain
 
             Exit Sub
         Else
-            frmProgressBar3.ProBar.Value = frmProgressBar3.ProBar.Maximum
-            System.Threading.Thread.Sleep(500)
             frmProgressBar3.Close()
             frmProgressBar3.Dispose()
 
@@ -239,8 +242,6 @@ Partial Friend Class frmMain
                 If F_CheckOutFile(3, D3_val, OutListArray, outFileNameStr, D3_gErrInfo) = False Then
                     LogLineNo = LogLineNo + 1
                     Call F_WriteLogFile(LogFileName, LogProName, CStr(LogLineNo), "▲" & D3_gErrInfo)
-                    LogLineNo = LogLineNo + 1
-                    Call F_WriteLogFile(LogFileName, LogProName, CStr(LogLineNo), "□処理終了")
 
                     D3_gErrInfo = "本文書き戻し処理でエラーが発生しました。"
                     MessageBox.Show("処理は正常に終了しませんでした。" & vbNewLine & D3_gErrInfo, g_AppliTitle, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
