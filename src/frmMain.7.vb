@@ -196,7 +196,7 @@ Partial Friend Class frmMain
         Try
             B2iParaName.P2_DarcyCheck = P2_DarcyCheck.Checked
         Catch ex As Exception
-            B2iParaName.P2_NumbleUseCheck = False
+            B2iParaName.P2_DarcyCheck = False
             ErrMessage = ErrMessage & "「2.索引データ生成(連続するノンブル処理フラグ)」設定エラー" & vbCrLf
         End Try
         '2.索引データ生成(ダーシ文字)
@@ -217,7 +217,7 @@ Partial Friend Class frmMain
         Try
             B2iParaName.P2_SPLITText = P2_SPLITText.Text
         Catch ex As Exception
-            B2iParaName.P2_KugiriText = "／"
+            B2iParaName.P2_SPLITText = "／"
             ErrMessage = ErrMessage & "「2.索引データ生成(付加文字指定の区切り文字)」設定エラー" & vbCrLf
         End Try
         '2.索引データ生成(出力ファイル)
