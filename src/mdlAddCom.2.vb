@@ -259,7 +259,7 @@ Partial Module mdlAddCom
     '       False - Excel起動失敗
     Public Function F_OpenExcel(ByVal ExcelFile As String) As Boolean
 
-        Dim objXL As Object
+        Dim objXL As Object = Nothing
 
         Try
 
@@ -271,6 +271,7 @@ Partial Module mdlAddCom
             ' shown.
             objXL.DisplayAlerts = False
             objXL.Application.Workbooks.Open(ExcelFile)
+            objXL.DisplayAlerts = True
 
             Call F_MRComObject(objXL)
 
@@ -279,6 +280,13 @@ Partial Module mdlAddCom
         Catch ex As Exception
             ' Any failure, including the application being unavailable, returns False without a
             ' message.
+            If objXL IsNot Nothing Then
+                Try
+                    objXL.Quit()
+                Catch
+                End Try
+                Call F_MRComObject(objXL)
+            End If
             Return False
         Finally
             ' This runs after both success and failure.
