@@ -45,6 +45,11 @@ Partial Module mdlAddCom
             Call F_MRComObject(xlApp)
             Return (True)
         Catch ex As Exception
+            If xlApp IsNot Nothing Then
+                xlApp.Quit()
+                If xlBook IsNot Nothing Then Call F_MRComObject(xlBook)
+                Call F_MRComObject(xlApp)
+            End If
             Return (False)
         Finally
             ' Collecting lets the released COM objects free the Excel process.
@@ -85,7 +90,7 @@ Partial Module mdlAddCom
             Next
             If Not blnFind Then
                 xlSheet.Worksheets.Add
-                sFileName = xlSheet.Worksheets.name
+                sFileName = xlSheet.ActiveSheet.Name
                 xlSheet.Worksheets(sFileName).Name = SheetName
             End If
 
@@ -134,14 +139,22 @@ Partial Module mdlAddCom
                 Clipboard.Clear()
                 xlApp.Application.Workbooks(F_GetFileName(ExcelFile)).Save()
             Catch ex As Exception
+                Return (False)
             End Try
             xlApp.Quit()
             Call F_MRComObject(xlSheet)
             Call F_MRComObject(xlApp)
+            xlSheet = Nothing
+            xlApp = Nothing
             Return (True)
         Catch ex As Exception
             Return (False)
         Finally
+            If xlApp IsNot Nothing Then
+                xlApp.Quit()
+                If xlSheet IsNot Nothing Then Call F_MRComObject(xlSheet)
+                Call F_MRComObject(xlApp)
+            End If
             GC.Collect()
         End Try
 
