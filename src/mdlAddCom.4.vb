@@ -152,12 +152,11 @@ Partial Module mdlAddCom
                         Drw("Matome_id_File") = DrwSUP("SUP_id_File")
                         Drw("Matome_id_Auto") = DrwSUP("SUP_id_Auto")
                     Else
-                        ' A tab is written only once the id_File list so far is non-empty. Items
-                        ' before the first non-empty id therefore join the next item with no
-                        ' separator. Example: item 1 blanked (id ""), item 2 id "9" gives id_File
-                        ' "9" and NumbleNo1 equal to item 2's number alone. With ids "7", blank,
+                        ' A tab is written before every item after the first, so the lists stay
+                        ' lined up by position. Example: item 1 blanked (id ""), item 2 id "9" gives
+                        ' id_File "" tab "9" and NumbleNo1 "" tab item 2's number. With ids "7", blank,
                         ' "9" the result is "7" tab "" tab "9".
-                        If (Drw("Matome_id_File") <> "") Then
+                        If (SUP_cnt > 0) Then
                             Drw("Matome_NumbleNo1") &= vbTab
                             Drw("Matome_NumbleNo2") &= vbTab
                             Drw("Matome_DanNo") &= vbTab
@@ -413,9 +412,9 @@ Partial Module mdlAddCom
                         DrwSUP_Org.Matome_id_File = DrwSUP_sub.SUP_id_file
                         DrwSUP_Org.Matome_id_Auto = DrwSUP_sub.SUP_id_auto
                     Else
-                        ' Same separator rule as the first function: no tab is written until the
-                        ' gathered id_File text is non-empty.
-                        If (DrwSUP_Org.Matome_id_File <> "") Then
+                        ' Same separator rule as the first function: a tab is written before every
+                        ' item after the first.
+                        If (SUP_cnt > 0) Then
                             DrwSUP_Org.Matome_NumbleNo1 = DrwSUP_Org.Matome_NumbleNo1 + vbTab
                             DrwSUP_Org.Matome_NumbleNo2 = DrwSUP_Org.Matome_NumbleNo2 + vbTab
                             DrwSUP_Org.Matome_DanNo = DrwSUP_Org.Matome_DanNo + vbTab
