@@ -157,10 +157,10 @@ Partial Module mdlAddCom
                         ElseIf g_B2iPARAData.Para_Op_OutCommand.Same_Bunrui = True Then
                             ' Here the grouping key is classification, reading, print text and
                             ' index target instead.
-                            If Not (dtRow("Out_分類") = dtDataTable.Rows(nRowNo - 1).Item("Out_分類") And
-                                    dtRow("Out_よみ") = dtDataTable.Rows(nRowNo - 1).Item("Out_よみ") And
+                            If Not (F_DBNullToEmpty(dtRow("Out_分類")) = F_DBNullToEmpty(dtDataTable.Rows(nRowNo - 1).Item("Out_分類")) And
+                                    F_DBNullToEmpty(dtRow("Out_よみ")) = F_DBNullToEmpty(dtDataTable.Rows(nRowNo - 1).Item("Out_よみ")) And
                                     dtRow("Out_印刷") = dtDataTable.Rows(nRowNo - 1).Item("Out_印刷") And
-                                    dtRow("Out_索引対象") = dtDataTable.Rows(nRowNo - 1).Item("Out_索引対象")) Then
+                                    F_DBNullToEmpty(dtRow("Out_索引対象")) = F_DBNullToEmpty(dtDataTable.Rows(nRowNo - 1).Item("Out_索引対象"))) Then
                                 firstFlg = True
                             End If
                         ElseIf g_B2iPARAData.Para_Op_OutCommand.Same_Nini = True Then
@@ -169,8 +169,8 @@ Partial Module mdlAddCom
                                 ' Names in Same_NiniList are given without the "Out_" prefix. An
                                 ' empty list leaves bContinue True, so later rows never emit an
                                 ' item command.
-                                If dtRow("Out_" + g_B2iPARAData.Para_Op_OutCommand.Same_NiniList.Item(ni)) _
-                                    <> dtDataTable.Rows(nRowNo - 1).Item("Out_" + g_B2iPARAData.Para_Op_OutCommand.Same_NiniList.Item(ni)) Then
+                                If F_DBNullToEmpty(dtRow("Out_" + g_B2iPARAData.Para_Op_OutCommand.Same_NiniList.Item(ni))) _
+                                    <> F_DBNullToEmpty(dtDataTable.Rows(nRowNo - 1).Item("Out_" + g_B2iPARAData.Para_Op_OutCommand.Same_NiniList.Item(ni))) Then
                                     bContinue = False
                                     Exit For
                                 End If
@@ -452,8 +452,8 @@ Partial Module mdlAddCom
                                 ' Unlike the other tests, this one reads the table rows, not
                                 ' pIndexPara, so any listed column can be compared, not only the
                                 ' eight copied fields.
-                                If dtRow("Out_" + g_B2iPARAData.Para_Op_OutCommand.Same_NiniList.Item(ni)) _
-                                    <> dtDataTable.Rows(nRowNo - 1).Item("Out_" + g_B2iPARAData.Para_Op_OutCommand.Same_NiniList.Item(ni)) Then
+                                If F_DBNullToEmpty(dtRow("Out_" + g_B2iPARAData.Para_Op_OutCommand.Same_NiniList.Item(ni))) _
+                                    <> F_DBNullToEmpty(dtDataTable.Rows(nRowNo - 1).Item("Out_" + g_B2iPARAData.Para_Op_OutCommand.Same_NiniList.Item(ni))) Then
                                     bContinue = False
                                     Exit For
                                 End If
@@ -530,6 +530,13 @@ Partial Module mdlAddCom
             Return False
         End Try
 
+    End Function
+
+    Private Function F_DBNullToEmpty(ByVal value As Object) As Object
+        If IsDBNull(value) Then
+            Return ""
+        End If
+        Return value
     End Function
 
 End Module
