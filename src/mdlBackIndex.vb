@@ -139,10 +139,10 @@ Module mdlBackIndex
 
             For i = 0 To g_B2iPARAData.Para_Main_Input.InFileList.Count - 1
 
-                RepCommentTableOne.Clear()
+                RepCommentTableOne = New List(Of T_TableList)
                 StyleElementList.Clear()
 
-                ' Every pass adds the same RepCommentTableOne instance, cleared at the top of the
+                ' Every pass adds a new RepCommentTableOne instance, created at the top of the
                 ' loop, so the entries of g_RepCommentTable are indexed by i in step with
                 ' InFileList.
                 g_RepCommentTable.Add(RepCommentTableOne)
