@@ -20,6 +20,7 @@ Module mdlConvTag
         Dim CDocument As Object
         Dim FileOpenFlg As Boolean
         Dim Hani_Table_Flg As Boolean
+        Dim HaniTableFlgList As New List(Of Boolean)
         Dim TableList As List(Of T_TableList)
         Dim ResultTextFileName As String = ""
         Dim ResultIndexTextFileName As String = ""
@@ -151,8 +152,9 @@ Module mdlConvTag
 
             For i = 0 To ConvTagLocalData.InFileList.Count - 1
                 '   スタイル一覧を作成する
-                TableList.Clear()
+                TableList = New List(Of T_TableList)
                 StyleList.Clear()
+                Hani_Table_Flg = False
 
                 g_RepCommentTable.Add(TableList)
 
@@ -161,8 +163,8 @@ Module mdlConvTag
                         Exit Function
                     End If
 
-                    ' Hani_Table_Flg is only ever set to True. Once one file sets it, it stays
-                    ' True for every later file and for the whole replace loop.
+                    ' Hani_Table_Flg is reset for each file and kept per file for the replace
+                    ' loop.
                     If g_B2iPARAData.Para_Op_Whole.Hani_TableObject = True Then
                         '   表外文テキストボックス内部の置換が設定されている場合
                         Hani_Table_Flg = True
@@ -176,6 +178,7 @@ Module mdlConvTag
                 End If
 
                 '   コメント置換情報の退避
+                HaniTableFlgList.Add(Hani_Table_Flg)
                 If F_RepMCB2CommentDelete(InTextFileList(i), InTextFileList(i), g_RepCommentTable(i), StyleList, 0, Hani_Table_Flg) = False Then
                     Exit Function
                 End If
@@ -196,6 +199,7 @@ Module mdlConvTag
                 Call F_WriteLog2(FuncName & "：［索引タグ置換処理］" & CStr(i + 1) & "_置換", LogFileName, TickCount, True)
 
                 '   出力ファイル置換文字の復帰
+                Hani_Table_Flg = HaniTableFlgList(i)
                 If F_RepMCB2CommentReturn(OutTextFileList(i), OutTextFileList(i), g_RepCommentTable(i), Hani_Table_Flg) = False Then
                     Exit Function
                 End If
@@ -353,9 +357,9 @@ Module mdlConvTag
 
             ' The intermediate output is always UTF-16 with a byte order mark, whatever the input
             ' encoding was.
-            Dim writer As System.IO.StreamWriter = New System.IO.StreamWriter(OutFilename, False, System.Text.Encoding.Unicode)
-            writer.Write(IOtextdata)
-            writer.Close()
+            Using writer As System.IO.StreamWriter = New System.IO.StreamWriter(OutFilename, False, System.Text.Encoding.Unicode)
+                writer.Write(IOtextdata)
+            End Using
         Catch ex As Exception
             ErrMessage = "索引タグを置換できませんでした。"
             F_ConvertTagTool = False
@@ -431,7 +435,7 @@ Module mdlConvTag
 
                 Exit Function
             End If
-            If F_CheckMCB2VerAndFile(g_B2iPARAData.Para_Main_Input.InFileList, ErrMessage, False) = False Then
+            If F_CheckMCB2VerAndFile(ConvTagLocalData.InFileList, ErrMessage, False) = False Then
 
                 ' F_CheckMCB2VerAndFile supplies ErrMessage here, and the return value stays
                 ' False.
@@ -506,6 +510,7 @@ Module mdlConvTag
             F_MakeConvInputTextFile = True
 
         Catch ex As Exception
+            ErrMessage = ex.Message
             F_MakeConvInputTextFile = False
             Exit Function
         Finally
