@@ -42,7 +42,7 @@ Module mdlEdit
             Try
                 FileOpen(5, OutTextFile, OpenMode.Output)
             Catch ex As Exception
-                Return False
+                Throw
             End Try
             Dim sLine As String
             For iRows = 1 To Rows
@@ -54,7 +54,7 @@ Module mdlEdit
                     End If
                     ' Text is the cell's displayed, formatted string, such as "1,234.50", not its
                     ' raw value.
-                    sLine = sLine & oBook.WorkSheets(SheetName).Cells(iRows, iColumns).Text
+                    sLine = sLine & oBook.WorkSheets(SheetName).UsedRange.Cells(iRows, iColumns).Text
                 Next iColumns
                 PrintLine(5, sLine)
             Next iRows
@@ -63,6 +63,7 @@ Module mdlEdit
             F_MRComObject(oExcel)
             Return True
         Catch ex As Exception
+            P_QuitExcel(oExcel, oBook)
             Return False
         Finally
             ' File number 5 is closed on every exit path, including failures.
@@ -100,10 +101,21 @@ Module mdlEdit
             F_MRComObject(oExcel)
             Return True
         Catch ex As Exception
+            P_QuitExcel(oExcel, oBook)
             Return False
         Finally
             System.GC.Collect()
         End Try
     End Function
+
+    Private Sub P_QuitExcel(ByVal oExcel As Object, ByVal oBook As Object)
+        If oExcel Is Nothing Then Return
+        Try
+            oExcel.Quit()
+        Catch
+        End Try
+        If oBook IsNot Nothing Then F_MRComObject(oBook)
+        F_MRComObject(oExcel)
+    End Sub
 
 End Module
