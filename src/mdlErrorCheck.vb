@@ -571,6 +571,7 @@ Module mdlErrorCheck
             Dim IDList As ArrayList
 
             IDList = New ArrayList
+            Dim IDLineList As ArrayList = New ArrayList
             Dim rtn2 As Boolean
 
             rtn2 = True
@@ -666,7 +667,7 @@ Module mdlErrorCheck
                             For i = 0 To IDList.Count - 1
                                 If vAryData(7) = IDList.Item(i) Then
                                     rtn2 = False
-                                    Call F_WriteIniFileValue(CheckResult, Nowchk, MyCount2.ToString & "行目の「id」", CStr(i + 2) & "行目 と重複している「" & vAryData(7) & "」が使用されています。", False)
+                                    Call F_WriteIniFileValue(CheckResult, Nowchk, MyCount2.ToString & "行目の「id」", CStr(IDLineList.Item(i)) & "行目 と重複している「" & vAryData(7) & "」が使用されています。", False)
                                     Exit For
                                 End If
                             Next
@@ -674,6 +675,7 @@ Module mdlErrorCheck
                         ' Every data row is added, including an empty id. The duplicate loop above
                         ' only runs for non-empty ids.
                         IDList.Add(vAryData(7))
+                        IDLineList.Add(MyCount2)
                         ' Field 9 is required and must be numeric. Field 10 is optional, but must
                         ' be numeric when present.
                         If vAryData(9) = "" Then

@@ -321,11 +321,14 @@ Public Class Tab2Tests
         Environment.SetEnvironmentVariable("STUB_OPEN_LOG", log)
         g_MakeIndexErrCheck = True
         Try
-            File.AppendAllText(info, "大|やま||山|x|N|ちめい|2_7|山|14|1|N|N".Replace("|", vbTab) & vbCrLf, Encoding.Default)
+            File.AppendAllText(info, "大|やま||山|x|N|ちめい|2_7|山|14|1|N|N".Replace("|", vbTab) & vbCrLf & "大|やま||山||N|ちめい|1_3|山|15|1|N|N".Replace("|", vbTab) & vbCrLf, Encoding.Default)
             frm.P2_inFileNameText.Text = info
 
             Assert.Contains("索引情報ファイルの書式に問題がある可能性があります。", Assert.Single(F_AnswerMessages(Sub() frm.RunBut1.PerformClick(), DialogResult.Yes)))
-            Assert.Contains("15行目の「関係」", File.ReadAllText(WaitOpened(log)))
+            Dim report As String = File.ReadAllText(WaitOpened(log))
+            Assert.Contains("15行目の「関係」", report)
+            '重複した id は、先に使われた行の番号を示す
+            Assert.Contains("16行目の「id」=3行目 と重複", report)
             Assert.False(File.Exists(frm.P2_outFileNameText.Text))
         Finally
             g_MakeIndexErrCheck = False
