@@ -529,6 +529,7 @@ Partial Module mdlLoadSave
         If mdlOptionCommon.F_GetIniFileValue(B2iFileName, "MAIN_BACK", "BackFileListMax", "0", lngTemp) = False Then
             Return False
         End If
+        LoadData.BackFileList.Clear()
         ' Both values of an entry are read straight into InFileData before it is added. The
         ' section naming follows the same pattern as the marker file list, for example
         ' MAIN_BACK_BackFileList_0.
