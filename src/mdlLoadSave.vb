@@ -353,8 +353,8 @@ Partial Module mdlLoadSave
                                       , ByRef ErrMessage As String) As Boolean
         ErrMessage = ""
         Dim Bi4Version As String = ""
-        ' The empty Catch swallows any exception. The function then returns False, the Boolean
-        ' default, and ErrMessage keeps whatever it held at that point, which may be empty.
+        ' Any exception is caught, and the function returns False with the exception's
+        ' message in ErrMessage.
         Try
             If LoadSaveMode = 0 Then
                 ' The cancel flag is reset only when loading.
@@ -424,6 +424,8 @@ Partial Module mdlLoadSave
             ErrMessage = ""
             Return True
         Catch ex As Exception
+            ErrMessage = ex.Message
+            Return False
         Finally
         End Try
     End Function
