@@ -61,6 +61,7 @@ Module mdlMCB2
             ' open.
             If FileOpenFlg Then
                 AppMCB2.Documents.Close(MCB2File)
+                FileOpenFlg = False
             End If
 
             F_ExportMCB2ExText = True
@@ -69,6 +70,9 @@ Module mdlMCB2
             F_ExportMCB2ExText = False
             GoTo F_ExportMCB2ExTextEnd
         Finally
+            If FileOpenFlg Then
+                F_CloseMCB2File(AppMCB2, B2Doc, MCB2File)
+            End If
             B2Doc = Nothing
         End Try
 
@@ -410,6 +414,9 @@ F_ExportMCB2ExTextEnd:
                                     g_B2iPARAData.Para_Op_Whole.Hani_TextBox, _
                                     g_B2iPARAData.Para_Op_Whole.Hani_TableObject, _
                                     MCB2TextClear) Then
+                If OpenFlg Then
+                    F_CloseMCB2File(g_AppMCB2, B2Doc, MCB2File)
+                End If
                 Return False
             End If
 
@@ -430,6 +437,9 @@ F_ExportMCB2ExTextEnd:
             Return True
 
         Catch ex As Exception
+            If OpenFlg Then
+                F_CloseMCB2File(g_AppMCB2, B2Doc, MCB2File)
+            End If
             Return False
         Finally
             B2Doc = Nothing
@@ -589,7 +599,7 @@ FileLoadErr:
 
         ' Run waits for the tool to exit (third argument True) and returns its exit code. Window
         ' style 1 shows the tool's window.
-        RetVal = MyWshShell.Run(l_B2autoExecVerEXE & " " & FileStr, 1, True)
+        RetVal = MyWshShell.Run("""" & l_B2autoExecVerEXE & """ " & FileStr, 1, True)
 
         ' Exit code 0 means failure; any nonzero code counts as success.
         If RetVal = 0 Then
@@ -613,7 +623,7 @@ FileLoadErr:
         Dim MyWshShell As Object
         MyWshShell = CreateObject("WScript.Shell")
 
-        RetVal = MyWshShell.Run(l_B2autoExecVerEXE & " -V", 1, True)
+        RetVal = MyWshShell.Run("""" & l_B2autoExecVerEXE & """ -V", 1, True)
 
         If RetVal = 0 Then
             RetVersion = "未指定"
