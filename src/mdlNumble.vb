@@ -99,11 +99,11 @@ Module mdlNumble
 
         ' Values of 4000 and above cannot be written with these letters, so they are returned
         ' unchanged, with True.
-        If ARABICSUCHI >= 4000 Then
-            ROMANSUCHI = ARABICSUCHI
-            Return True
-        End If
         Try
+            If ARABICSUCHI >= 4000 Then
+                ROMANSUCHI = ARABICSUCHI
+                Return True
+            End If
             ' Digits are taken from the lowest. i moves 1, 3, 5, 7 over "IVXLCDM", so position i
             ' holds the one-letter, i + 1 the five-letter and i + 2 the ten-letter of that decimal
             ' place. Example: 1994 gives IV, XC, CM, M, read as "MCMXCIV".
@@ -384,7 +384,10 @@ Module mdlNumble
                 ' Example: NumOneFormat "1", "2", "1" turns ids "1", "2", "3" into "1", "2", "1",
                 ' so files 1 and 3 are sorted and merged as one.
                 For i = 0 To NumOneFormat.Count - 1
-                    tmp2(j) = Replace(tmp2(j), i + 1, NumOneFormat(i))
+                    If tmp2(j) = CStr(i + 1) Then
+                        tmp2(j) = NumOneFormat(i)
+                        Exit For
+                    End If
                 Next
             Next
 
@@ -1546,9 +1549,9 @@ L1:
                 For i = 0 To AddStringList.Count - 1
                     If AddStringUse = True And AddStringList.Count > 0 Then
                         tmpNumCaption.Add("")
-                        ' Each entry is built from the tokens of AddStringList(0) in their order.
+                        ' Each entry is built from the tokens of AddStringList(i) in their order.
                         ' Example: "p.@ノンブル1-@段" yields "@ノンブル1@段".
-                        NumCaption = Split(AddStringList(0), "@")
+                        NumCaption = Split(AddStringList(i), "@")
                         For j = 1 To UBound(NumCaption)
                             If LCase(Left(NumCaption(j), 5)) = LCase("ノンブル1") Then
                                 tmpNumCaption(i) = tmpNumCaption(i) & "@" & "ノンブル1"
@@ -1613,7 +1616,7 @@ L1:
                         Else
                             ' Without AddStringUse only the placeholders are filled; template text
                             ' is never printed.
-                            d3(j) = tmpNumCaption(FileParts(j) - 1)
+                            d3(j) = "@ノンブル1"
                         End If
                         temp = temp2
                     Next j
@@ -1630,6 +1633,17 @@ L1:
                     MainParts = Split(m1(i), "／")
                     d3 = Split(fNo(i), "／")
                     FileParts = Split(fNo2(i), "／")
+                    ' NumbleKugiri goes before each non-empty entry when text already precedes it,
+                    ' so the text never ends with the separator.
+                    If ResoultNumble <> "" Then
+                        ResoultNumble = ResoultNumble & NumbleKugiri
+                    End If
+                    If ResoultNumble2 <> "" Then
+                        ResoultNumble2 = ResoultNumble2 & NumbleKugiri
+                    End If
+                    If temp4 <> "" Then
+                        temp4 = temp4 & NumbleKugiri
+                    End If
                     ' j is 0 for a single reference; a range has parts 0 and 1.
                     For j = 0 To UBound(NumParts1)
                         temp1 = d3(j)      'フィールド
@@ -1698,16 +1712,6 @@ L1:
                         ResoultNumble2 = ResoultNumble2 & tmp4
                         temp4 = temp4 & DanParts(j)
                     Next
-                    ' NumbleKugiri is added after each non-empty entry except the last.
-                    If ResoultNumble <> "" And i <> UBound(d1) Then
-                        ResoultNumble = ResoultNumble & NumbleKugiri
-                    End If
-                    If ResoultNumble2 <> "" And i <> UBound(d1) Then
-                        ResoultNumble2 = ResoultNumble2 & NumbleKugiri
-                    End If
-                    If temp4 <> "" And i <> UBound(d1) Then
-                        temp4 = temp4 & NumbleKugiri
-                    End If
                 End If
             Next i
             ' The 段 numbers, collected with the same separators, replace the caller's DanNo.
@@ -1744,9 +1748,9 @@ L1:
                         Return False
                     End If
                 Else
-                    ' Only the first character of the file number is tested here. A non-numeric
-                    ' remainder makes CInt below throw, which returns False with ErrMessage empty.
-                    If Char.IsDigit(idAdd(0), 0) = False Then
+                    ' The file number must be numeric and start with a digit, so CInt below does
+                    ' not throw.
+                    If IsNumeric(idAdd(0)) = False OrElse Char.IsDigit(idAdd(0), 0) = False Then
                         ErrMessage = "索引情報一覧のidのファイルNoは、半角数字である必要があります。"
                         Return False
                     End If
@@ -1756,7 +1760,7 @@ L1:
                         ErrMessage = "索引情報一覧のidのファイルNoが、ノンブル処理で指定されているファイル数を超えています。"
                         Return False
                     End If
-                    If CInt(idAdd(0)) < 0 Then
+                    If CInt(idAdd(0)) < 1 Then
                         ErrMessage = "索引情報一覧のidのファイルNoは、1 以上である必要があります。"
                         Return False
                     End If
@@ -1885,7 +1889,7 @@ L1:
                                     logMessage = Count.ToString & "行目の「id」=id書式（半角数字_半角数字）と異なるデータ「" & p.id & "」が使用されています。"
                                     streamW.WriteLine(logMessage)
                                 Else
-                                    If idAdd(0) < 0 Or idAdd(1) < 0 Then
+                                    If idAdd(0) < 1 Or idAdd(1) < 1 Then
                                         CheckOK = False
                                         logMessage = Count.ToString & "行目の「id」=半角数字が 1 以上でないid書式（半角数字_半角数字）「" & p.id & "」が使用されています。"
                                         streamW.WriteLine(logMessage)
@@ -1901,12 +1905,12 @@ L1:
                                         logMessage = Count.ToString & "行目の「id」=「ID番号を通し番号で付加する」の場合はid書式が""1_○""以外の「" & p.id & "」が使用されています。"
                                         streamW.WriteLine(logMessage)
                                     End If
-                                ElseIf Numble_AddUse = True And NumbleFormatCount < CInt(idAdd(0)) Then
+                                ElseIf Numble_AddUse = True AndAlso IsNumeric(idAdd(0)) AndAlso NumbleFormatCount < CInt(idAdd(0)) Then
                                     '★ノンブル処理で指定されているファイル数を超えていないか
                                     CheckOK = False
                                     logMessage = Count.ToString & "行目の「id」=id番号がノンブル処理で指定されているファイル数（" & CStr(NumbleFormatCount) & "）を超えています。「" & p.id & "」が使用されています。"
                                     streamW.WriteLine(logMessage)
-                                ElseIf InFileListCount < CInt(idAdd(0)) Then
+                                ElseIf IsNumeric(idAdd(0)) AndAlso InFileListCount < CInt(idAdd(0)) Then
                                     '★入力ファイル数を超えていないか
                                     CheckOK = False
                                     logMessage = Count.ToString & "行目の「id」=id番号のファイルNoが入力ファイルの数（" & CStr(InFileListCount) & "）を超えています。「" & p.id & "」が使用されています。"

@@ -118,6 +118,13 @@ Public Class Tab2Tests
         p.P2_NumText = "上%N／下%N"
         p.P2_DarcyAddCheck = True
         Assert.Contains("山" & vbTab & "上3,4,5,下9", RunTab2(p))
+        '…続くノンブルには、そのファイルの付加文字列にある番号だけ（ほかのファイルの段番号は付けない）
+        Dim p2 As IndexDialogPara = NewPara(NewDirWithInfo(), "索引ID", g_SortName(0))
+        File.AppendAllText(p2.P2_inFileNameText, "中|き||木||N|しょくぶつ|2_7|木|14|1|N|N".Replace("|", vbTab) & vbCrLf, Encoding.Default)
+        p2.P2_NumAddCheck = True
+        p2.P2_DarcyAddCheck = True
+        p2.P2_NumText = "上%N-%D／下%N"
+        Assert.Contains("木" & vbTab & "上3-2,下10,14", RunTab2(p2))
         p.P2_DarcyAddCheck = False
 
         'ノンブルを出力しない
