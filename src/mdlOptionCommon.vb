@@ -83,7 +83,7 @@ Module mdlOptionCommon
         Try
             If DQflg Then setValue = """" & setValue & """"
             Dim ret As UInt32 = IniApi.WritePrivateProfileString(SectionName, KeyName, setValue, IniFileName)
-            Return True
+            Return (ret <> 0)
         Catch ex As Exception
             Return False
         End Try
@@ -174,7 +174,7 @@ Module mdlOptionCommon
             ANSIText = ""
             TempFileReader = New System.IO.StreamReader(midFileName, System.Text.Encoding.Default)
             Do While TempFileReader.Peek > -1
-                ANSIText = ANSIText & TempFileReader.ReadLine
+                ANSIText = ANSIText & TempFileReader.ReadToEnd
             Loop
             TempFileReader.Close()
 
@@ -237,6 +237,7 @@ Module mdlOptionCommon
         midFileName = ""
         '変換前のテンポラリファイル名取得
         F_GetTempFile(g_DefaultTempPath & "ansitouni.tmp", midFileName)
+        F_DeleteFile(midFileName)
 
         'エンコードの種類で分岐して変換実行
         Select Case EncodeNo
@@ -567,7 +568,7 @@ Module mdlOptionCommon
 
             FolderItem = StrFolder.GetFile(FileName)
 
-            Return Format(FolderItem.DateLastModified, "yyyy.MM.dd hh:mm:ss")
+            Return Format(FolderItem.DateLastModified, "yyyy.MM.dd HH:mm:ss")
 
         Catch ex As Exception
             Return ("")
@@ -736,6 +737,10 @@ Module mdlOptionCommon
 
             strShortPath = New Text.StringBuilder(80)
             intResult = GetShortPathName(strLongPath, strShortPath, strShortPath.Capacity)
+            If intResult > strShortPath.Capacity Then
+                strShortPath = New Text.StringBuilder(intResult)
+                intResult = GetShortPathName(strLongPath, strShortPath, strShortPath.Capacity)
+            End If
 
             If reName = False Then F_DeleteFile(strLongPath)
 
@@ -1548,6 +1553,7 @@ Module mdlOptionCommon
 
             Return (True)
         Catch ex As Exception
+            If FileWriter IsNot Nothing Then FileWriter.Close()
             Return (False)
         End Try
     End Function
@@ -1895,6 +1901,7 @@ Module mdlOptionCommon
 
             objCom = CreateObject("InternetExplorer.application")
             IEPath = objCom.path & "iexplore.exe" 'EXEまでのパス。IEの場合だけは別扱い
+            objCom.Quit()
             F_MRComObject(objCom)
             objCom = Nothing
 
@@ -1997,18 +2004,18 @@ Module mdlOptionCommon
             Select Case RunMode
                 Case 0  'Perl 4 Idx
                     txtBuf = """" & ProjectName & """ P1I """ & ProjectName & """ """ & XMLFileName & """ """ & ProjectName & "\" & ProjectName & ".ot1"""
-                    Call F_WriteFile(BatFileName, b2xmlCMD & txtBuf)
+                    Call F_WriteFile(BatFileName, b2xmlCMD & txtBuf, True, False)
                 Case 1  'Perl 2 Txt
-                    txtBuf = """" & ProjectName & """ P2I """ & ProjectName & """ """ & ProjectName & "\" & ProjectName & ".ot1"""" """ & ProjectName & "\" & ProjectName & ".txt"""
-                    Call F_WriteFile(BatFileName, b2xmlCMD & txtBuf)
+                    txtBuf = """" & ProjectName & """ P2I """ & ProjectName & """ """ & ProjectName & "\" & ProjectName & ".ot1"" """ & ProjectName & "\" & ProjectName & ".txt"""
+                    Call F_WriteFile(BatFileName, b2xmlCMD & txtBuf, True, False)
                 Case 2
-                    txtBuf = """" & ProjectName & """ P2E """ & ProjectName & """ """ & ProjectName & "\" & ProjectName & ".txt"""" """ & ProjectName & "\" & ProjectName & ".ot2"""
-                    Call F_WriteFile(BatFileName, b2xmlCMD & txtBuf)
-                    txtBuf = """" & ProjectName & """ P1E """ & ProjectName & """ """ & ProjectName & "\" & ProjectName & ".ot2"""" """ & ProjectName & "\" & ProjectName & ".ot3"""
-                    Call F_WriteFile(BatFileName, b2xmlCMD & txtBuf)
+                    txtBuf = """" & ProjectName & """ P2E """ & ProjectName & """ """ & ProjectName & "\" & ProjectName & ".txt"" """ & ProjectName & "\" & ProjectName & ".ot2"""
+                    Call F_WriteFile(BatFileName, b2xmlCMD & txtBuf, True, False)
+                    txtBuf = """" & ProjectName & """ P1E """ & ProjectName & """ """ & ProjectName & "\" & ProjectName & ".ot2"" """ & ProjectName & "\" & ProjectName & ".ot3"""
+                    Call F_WriteFile(BatFileName, b2xmlCMD & txtBuf, True, False)
             End Select
 
-            Call F_WriteFile(BatFileName, "exit")
+            Call F_WriteFile(BatFileName, "exit", True, False)
 
             Return (True)
 
@@ -2426,7 +2433,7 @@ Module mdlOptionCommon
                 bs2 = System.Text.Encoding.Convert(enc1, enc2, bs1)
                 flg = False
                 For i = 0 To UBound(bs2)
-                    If bs2(i) = Asc("?"c) Then
+                    If bs2(i) = Asc("?"c) AndAlso CStr(ChageCheck.Current) <> "?" Then
                         flg = True
                         Exit For
                     End If
