@@ -150,6 +150,8 @@ Partial Module mdlSORT
         ' Only the six fields written above go through the conversion; Kankei and the other fields
         ' keep their row values.
         If F_CodeConvert(fp_temp, fp_temp2, 2, True, wCode) = False Then
+            Call F_DeleteFile(fp_temp, True)
+            Call F_DeleteFile(fp_temp2, True)
             F_SetNiniSORTKey2 = False
             Exit Function
         End If
@@ -157,7 +159,7 @@ Partial Module mdlSORT
         wsaki = ""
         sdata = ""
         i = -1
-        Dim fps As StreamReader
+        Dim fps As StreamReader = Nothing
         Try
             ' The converted file is read in the system's ANSI code page, so F_CodeConvert's output
             ' must be in that encoding.
@@ -178,6 +180,11 @@ Partial Module mdlSORT
             Loop
             fps.Close()
         Catch ex As Exception
+            If fps IsNot Nothing Then
+                fps.Close()
+            End If
+            Call F_DeleteFile(fp_temp, True)
+            Call F_DeleteFile(fp_temp2, True)
             F_SetNiniSORTKey2 = False
             Exit Function
         End Try
