@@ -90,6 +90,9 @@ Partial Module mdlSORT
 						OneRecData(K).SakuinTaisho = CStr(row("ST_SakuinTaisho"))
 					Catch ex As Exception
 						F_KakoDefSortKey2 = False
+						Sread.Close()
+						F_DeleteFile(SortFrom, True)
+						F_DeleteFile(SortTo, True)
 						Exit Function
 					End Try
 					
@@ -104,16 +107,23 @@ Partial Module mdlSORT
 				Next 
 			Catch ex As Exception
 				F_KakoDefSortKey2 = False
+				Sread.Close()
+				F_DeleteFile(SortFrom, True)
+				F_DeleteFile(SortTo, True)
 				Exit Function
 			Finally
 				Sread.Close()
 			End Try
 		Catch ex As Exception
 			F_KakoDefSortKey2 = False
+			F_DeleteFile(SortFrom, True)
+			F_DeleteFile(SortTo, True)
 			Exit Function
 		End Try
 		If Not F_CodeConvert(SortFrom, SortTo, 2, True, Temp) Then
 			F_KakoDefSortKey2 = False
+			F_DeleteFile(SortFrom, True)
+			F_DeleteFile(SortTo, True)
 			Exit Function
 		End If
 		
@@ -122,7 +132,7 @@ Partial Module mdlSORT
 		K = -1
 		
 		Try
-			Dim Sread As New System.IO.StreamReader(SortTo, System.Text.Encoding.Default)
+			Using Sread As New System.IO.StreamReader(SortTo, System.Text.Encoding.Default)
 			Before = Sread.ReadLine()
 			Do While Not Before Is Nothing
 				' Lines are matched to rows by position, so the converted file must keep one line
@@ -143,8 +153,11 @@ Partial Module mdlSORT
 				Before = Sread.ReadLine()
 			Loop 
 			Sread.Close()
+			End Using
 		Catch ex As Exception
 			F_KakoDefSortKey2 = False
+			F_DeleteFile(SortFrom, True)
+			F_DeleteFile(SortTo, True)
 			Exit Function
 		End Try
 		F_DeleteFile(SortFrom, True)
