@@ -81,11 +81,10 @@ Partial Module mdlSORT
 					For k = 0 To ArrayString(SortNo).Count - 1
 						'すでに当てはまった文字列中を検索（比較対象の文字列は１文字のみ）
 						SortTarget = ArrayString(SortNo).Item(k) '...１対多の文字が入っている配列の１つめ
-						' And binds tighter than Or, so "#" and "<" enter the inner loop against
-						' every pattern without the first-character or remaining-length test. "\"
-						' needs every test, and is refused right after an item that was itself
-						' "\".
-						If VB.LCase(VB.Left(SortTarget, 1)) = VB.LCase(strCheck) And SortString(SortNo).Count - j >= VB.Len(SortTarget) And strCheck = "\" And SortOK <> "\" Or strCheck = "#" Or strCheck = "<" Then
+						' "\", "#" and "<" enter the inner loop only when the pattern's first
+						' character matches and enough characters remain. "\" is also refused
+						' right after an item that was itself "\".
+						If VB.LCase(VB.Left(SortTarget, 1)) = VB.LCase(strCheck) And SortString(SortNo).Count - j >= VB.Len(SortTarget) And ((strCheck = "\" And SortOK <> "\") Or strCheck = "#" Or strCheck = "<") Then
 							'１対多の文字がありそのまま代入できる場合
 							SortCheckCount = SortCheckCount + 1
 							' After the first character, a "9" in the pattern accepts what
@@ -266,9 +265,9 @@ Partial Module mdlSORT
 		Start_i = 0
 		last_i = BunLength - 1
 		For i = Start_i To last_i
-			' Each pass adds at most one entry, only while i is greater than the current count.
+			' Each pass adds at most one entry, only while i is not less than the current count.
 			' Existing entries are never changed.
-			If i > yomiStr.Count Then
+			If i >= yomiStr.Count Then
 				yomiStr.Add(CheckStr)
 			End If
 		Next 
