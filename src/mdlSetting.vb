@@ -62,12 +62,13 @@ Module mdlSetting
             Return ""
         End If
         Dim Lefts As String = FileName
-        ' Ensures exactly one leading backslash on the relative part before the work folder is
-        ' prepended.
-        If Left(Lefts, 1) <> "\" Then
-            Lefts = "\" & Lefts
+        ' Ensures exactly one backslash between the work folder and the relative part.
+        If Left(Lefts, 1) = "\" Then
+            Lefts = Mid(Lefts, 2)
         End If
-        Lefts = g_B2iPARAData.Para_OutFolder.SagyoFolder & Lefts
+        Dim BaseFolder As String = g_B2iPARAData.Para_OutFolder.SagyoFolder
+        F_AddFileKugiri(BaseFolder, False)
+        Lefts = BaseFolder & Lefts
         Return Lefts
     End Function
     'ベースフォルダを取得
@@ -187,6 +188,7 @@ Module mdlSetting
             End If
             g_B2iPARAData.Para_ConvTag.OutFileList(counter) = OutList
         Next
+        Return True
 
 
     End Function
@@ -201,6 +203,8 @@ Module mdlSetting
         Dim PreInputForm As frmPreInput = New frmPreInput
         FrmTagConv.F_UpdataOutFileList(0)
         PreInputForm.F_UpdataOutFileList(0)
+        FrmTagConv.Dispose()
+        PreInputForm.Dispose()
 
         If g_B2iPARAData.Para_Main_Input.InFileList.Count = 0 Then
             F_GetBaseFolder("")
@@ -410,27 +414,43 @@ Module mdlSetting
                 For Count = 0 To g_B2iPARAData.Para_Main_Input.InFileList.Count - 1
                     'マーカーフォルダへのコピー
                     If Not g_OldB2iPARAData.Para_Main_Marker.MarkerFileList.Item(Count).FileName = "" Then
-                        F_CopyFile(g_OldB2iPARAData.Para_Main_Marker.MarkerFileList.Item(Count).FileName, g_B2iPARAData.Para_Main_Marker.MarkerFileList.Item(Count).FileName, True)
+                        If F_ExistFile(g_OldB2iPARAData.Para_Main_Marker.MarkerFileList.Item(Count).FileName) AndAlso Not F_CopyFile(g_OldB2iPARAData.Para_Main_Marker.MarkerFileList.Item(Count).FileName, g_B2iPARAData.Para_Main_Marker.MarkerFileList.Item(Count).FileName, True) Then
+                            ErrMessage = "ファイルのコピー時のエラー"
+                            Return False
+                        End If
                     End If
                     '書戻しフォルダへのコピー
                     If Not g_OldB2iPARAData.Para_Main_Back.BackFileList.Item(Count).FileName = "" Then
-                        F_CopyFile(g_OldB2iPARAData.Para_Main_Back.BackFileList.Item(Count).FileName, g_B2iPARAData.Para_Main_Back.BackFileList.Item(Count).FileName, True)
+                        If F_ExistFile(g_OldB2iPARAData.Para_Main_Back.BackFileList.Item(Count).FileName) AndAlso Not F_CopyFile(g_OldB2iPARAData.Para_Main_Back.BackFileList.Item(Count).FileName, g_B2iPARAData.Para_Main_Back.BackFileList.Item(Count).FileName, True) Then
+                            ErrMessage = "ファイルのコピー時のエラー"
+                            Return False
+                        End If
                     End If
                     'ID情報ファイルへコピー
                     If Not g_OldB2iPARAData.Para_TextFile.IDTextFile.Item(Count) = "" Then
-                        F_CopyFile(g_OldB2iPARAData.Para_TextFile.IDTextFile.Item(Count), g_B2iPARAData.Para_TextFile.IDTextFile.Item(Count), True)
+                        If F_ExistFile(g_OldB2iPARAData.Para_TextFile.IDTextFile.Item(Count)) AndAlso Not F_CopyFile(g_OldB2iPARAData.Para_TextFile.IDTextFile.Item(Count), g_B2iPARAData.Para_TextFile.IDTextFile.Item(Count), True) Then
+                            ErrMessage = "ファイルのコピー時のエラー"
+                            Return False
+                        End If
                     End If
                 Next
             End If
             '索引情報ファイルのコピー
             If Not g_OldB2iPARAData.Para_Main_Edit.SakuinInfoFile = "" Then
-                F_CopyFile(g_OldB2iPARAData.Para_Main_Edit.SakuinInfoFile, g_B2iPARAData.Para_Main_Edit.SakuinInfoFile, True)
+                If F_ExistFile(g_OldB2iPARAData.Para_Main_Edit.SakuinInfoFile) AndAlso Not F_CopyFile(g_OldB2iPARAData.Para_Main_Edit.SakuinInfoFile, g_B2iPARAData.Para_Main_Edit.SakuinInfoFile, True) Then
+                    ErrMessage = "ファイルのコピー時のエラー"
+                    Return False
+                End If
             End If
             If Not g_OldB2iPARAData.Para_Main_OutCommand.OutFileTagAdd = "" Then
-                F_CopyFile(g_OldB2iPARAData.Para_Main_OutCommand.OutFileTagAdd, g_B2iPARAData.Para_Main_OutCommand.OutFileTagAdd, True)
+                If F_ExistFile(g_OldB2iPARAData.Para_Main_OutCommand.OutFileTagAdd) AndAlso Not F_CopyFile(g_OldB2iPARAData.Para_Main_OutCommand.OutFileTagAdd, g_B2iPARAData.Para_Main_OutCommand.OutFileTagAdd, True) Then
+                    ErrMessage = "ファイルのコピー時のエラー"
+                    Return False
+                End If
             End If
             Return True
         Catch ex As Exception
+            ErrMessage = ex.Message
             Return False
         End Try
     End Function
@@ -752,6 +772,7 @@ Module mdlSetting
             Return True
 
         Catch ex As Exception
+            ErrMessage = ex.Message
             Return False
         Finally
             ' Runs on success, failure and exception, so MC-B2 is always shut after it was
