@@ -229,6 +229,7 @@ Module mdlSplitTab
             g_frmProgressBar.PROGRESSset()
             F_DoOutTabFile = True
         Catch ex As Exception
+            ErrMessage = "タブ区切り索引ファイル作成時にエラーが発生しました。" & vbCrLf & ex.Message
             F_DoOutTabFile = False
             Exit Function
         Finally
@@ -846,6 +847,12 @@ Module mdlSplitTab
                     Main_Out = Split(MainSp(M_SplitNum), "／")
                     File_Out = Split(FileSp(M_SplitNum), "／")
 
+                    ' A separator goes before each nonempty group when text already precedes it,
+                    ' so empty groups add nothing and the text never ends with the separator.
+                    If ResoultNumble <> "" Then
+                        ResoultNumble = ResoultNumble & NumbleKugiri
+                    End If
+
                     For I_REIGAI = 0 To UBound(Num_Out)
                         ' The templates come from FileSp as rewritten by the loop above, so this
                         ' loop must run after it.
@@ -886,13 +893,6 @@ Module mdlSplitTab
                         End If
                         ResoultNumble = ResoultNumble & NumbleOneWork
                     Next
-
-                    ' A separator follows each group that produced text, except the group at the
-                    ' last index. Empty groups add nothing, so when the group at the last index is
-                    ' empty, the text ends with the separator.
-                    If ResoultNumble <> "" And M_SplitNum <> UBound(NumSp) Then
-                        ResoultNumble = ResoultNumble & NumbleKugiri
-                    End If
                 End If
             Next
 
