@@ -280,13 +280,7 @@ Partial Module mdlAddCom
         Catch ex As Exception
             ' Any failure, including the application being unavailable, returns False without a
             ' message.
-            If objXL IsNot Nothing Then
-                Try
-                    objXL.Quit()
-                Catch
-                End Try
-                Call F_MRComObject(objXL)
-            End If
+            Call F_QuitExcel(objXL, Nothing)
             Return False
         Finally
             ' This runs after both success and failure.

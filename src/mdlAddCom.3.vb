@@ -45,11 +45,7 @@ Partial Module mdlAddCom
             Call F_MRComObject(xlApp)
             Return (True)
         Catch ex As Exception
-            If xlApp IsNot Nothing Then
-                xlApp.Quit()
-                If xlBook IsNot Nothing Then Call F_MRComObject(xlBook)
-                Call F_MRComObject(xlApp)
-            End If
+            Call F_QuitExcel(xlApp, xlBook)
             Return (False)
         Finally
             ' Collecting lets the released COM objects free the Excel process.
@@ -150,11 +146,7 @@ Partial Module mdlAddCom
         Catch ex As Exception
             Return (False)
         Finally
-            If xlApp IsNot Nothing Then
-                xlApp.Quit()
-                If xlSheet IsNot Nothing Then Call F_MRComObject(xlSheet)
-                Call F_MRComObject(xlApp)
-            End If
+            Call F_QuitExcel(xlApp, xlSheet)
             GC.Collect()
         End Try
 

@@ -63,7 +63,7 @@ Module mdlEdit
             F_MRComObject(oExcel)
             Return True
         Catch ex As Exception
-            P_QuitExcel(oExcel, oBook)
+            F_QuitExcel(oExcel, oBook)
             Return False
         Finally
             ' File number 5 is closed on every exit path, including failures.
@@ -101,21 +101,11 @@ Module mdlEdit
             F_MRComObject(oExcel)
             Return True
         Catch ex As Exception
-            P_QuitExcel(oExcel, oBook)
+            F_QuitExcel(oExcel, oBook)
             Return False
         Finally
             System.GC.Collect()
         End Try
     End Function
-
-    Private Sub P_QuitExcel(ByVal oExcel As Object, ByVal oBook As Object)
-        If oExcel Is Nothing Then Return
-        Try
-            oExcel.Quit()
-        Catch
-        End Try
-        If oBook IsNot Nothing Then F_MRComObject(oBook)
-        F_MRComObject(oExcel)
-    End Sub
 
 End Module

@@ -1913,6 +1913,16 @@ Module mdlOptionCommon
         End Try
         Return bRet
     End Function
+    'Excel を終了して（失敗しても続ける）、ブックとアプリケーションの COM ｵﾌﾞｼﾞｪｸﾄを開放する
+    Public Sub F_QuitExcel(ByVal oExcel As Object, ByVal oBook As Object)
+        If oExcel Is Nothing Then Return
+        Try
+            oExcel.Quit()
+        Catch
+        End Try
+        If oBook IsNot Nothing Then F_MRComObject(oBook)
+        F_MRComObject(oExcel)
+    End Sub
     Public Sub F_MRComObject(ByRef objCom As Object)
         ' COM ｵﾌﾞｼﾞｪｸﾄの開放
 
