@@ -18,7 +18,7 @@ Module mdlBackIndex
         Dim i As Long
         Dim j As Integer
 
-        Dim TODOEndFlg As Boolean = False
+        Dim FileOpenFlg As Boolean = False
 
         Dim TempPOSIOutFile As String = "" '書戻しファイル使用の中間ファイル
         Dim TempPOSIOutFile2 As String = ""
@@ -273,7 +273,7 @@ Module mdlBackIndex
 
                     'ドキュメントオープン
 
-                    If F_OpenMCB2File(g_AppMCB2, ObjectTemp, g_B2iPARAData.Para_Main_Back.BackFileList(CInt(i)).FileName, TODOEndFlg, ErrMessage, False) = False Then
+                    If F_OpenMCB2File(g_AppMCB2, ObjectTemp, g_B2iPARAData.Para_Main_Back.BackFileList(CInt(i)).FileName, FileOpenFlg, ErrMessage, False) = False Then
                         ErrMessage = "ドキュメントオープンエラー"
                         Return False
                     End If
@@ -324,7 +324,7 @@ Module mdlBackIndex
 
                     'ドキュメントクローズ
 
-                    If TODOEndFlg = True Then
+                    If FileOpenFlg = True Then
 
                         If F_CloseMCB2File(g_AppMCB2, ObjectTemp, g_B2iPARAData.Para_Main_Back.BackFileList(CInt(i)).FileName) = False Then
                             ErrMessage = "出力ファイルクローズ時のエラー"

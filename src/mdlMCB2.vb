@@ -201,7 +201,7 @@ F_ExportMCB2ExTextEnd:
         Dim AppProcessMCB2 As Boolean = True
 
         'MC-B2終了フラグ
-        Dim EndFlg As Boolean = False
+        Dim FileOpenFlg As Boolean = False
 
         'MC-B2プロセスが無い状態でCOM呼び出しすると自動起動するため、事前チェックを入れる
         'B2autoがインストールされていない場合、事前チェックを行う
@@ -240,7 +240,7 @@ F_ExportMCB2ExTextEnd:
             If Not F_CheckMCB2VerAndFile(FileList, ErrMessage, AppProcessMCB2) Then
                 Return False
             End If
-            If Not F_OpenMCB2File(g_AppMCB2, B2Doc, MCB2FileName, EndFlg, ErrMessage, False) Then
+            If Not F_OpenMCB2File(g_AppMCB2, B2Doc, MCB2FileName, FileOpenFlg, ErrMessage, False) Then
                 ErrMessage = "MC-B2文書が開けませんでした。"
                 Return False
             End If
@@ -265,9 +265,9 @@ F_ExportMCB2ExTextEnd:
             End If
 
             Try
-                ' EndFlg is True only when F_OpenMCB2File opened the document here, so a document
+                ' FileOpenFlg is True only when F_OpenMCB2File opened the document here, so a document
                 ' the user had open is left open.
-                If EndFlg Then
+                If FileOpenFlg Then
                     If Not F_CloseMCB2File(g_AppMCB2, B2Doc, MCB2FileName) Then
                         ErrMessage = "MC-B2文書を閉じる処理でエラーになりました。"
                         Return False
@@ -917,14 +917,14 @@ FileLoadErr:
     ''' <param name="AppMCB2">MC-B2アプリケーション</param>
     ''' <param name="B2Doc">MC-B2文書</param>
     ''' <param name="MCB2FileName">開くMC-B2文書名</param>
-    ''' <param name="VisibleFlg">元々開いていたかどうか判断するフラグ</param>
+    ''' <param name="FileOpenFlg">元々開いていたかどうか判断するフラグ</param>
     ''' <param name="ErrMessage">エラーメッセージ</param>
     ''' <returns>開いた場合True, 失敗した場合False</returns>
-    Public Function F_OpenMCB2File(ByRef AppMCB2 As Object, ByRef B2Doc As Object, ByRef MCB2FileName As String, ByRef VisibleFlg As Boolean, ByRef ErrMessage As String, Optional ByVal RealTimeComp As Boolean = False) As Boolean
+    Public Function F_OpenMCB2File(ByRef AppMCB2 As Object, ByRef B2Doc As Object, ByRef MCB2FileName As String, ByRef FileOpenFlg As Boolean, ByRef ErrMessage As String, Optional ByVal RealTimeComp As Boolean = False) As Boolean
 
         Try
             ErrMessage = ""
-            VisibleFlg = False
+            FileOpenFlg = False
 
             AppMCB2.DisplayAlerts = False
 
@@ -941,9 +941,9 @@ FileLoadErr:
 
             If Not F_CheckOpenMCB2File(MCB2FileName, AppMCB2) Then
                 B2Doc = AppMCB2.Documents.Open(MCB2FileName)
-                ' VisibleFlg becomes True only when this call opened the document. Callers use it
+                ' FileOpenFlg becomes True only when this call opened the document. Callers use it
                 ' to decide whether to close the document afterwards.
-                VisibleFlg = True
+                FileOpenFlg = True
             Else
                 B2Doc = g_AppMCB2.Documents.Item(MCB2FileName)
             End If
