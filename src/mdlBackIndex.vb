@@ -18,7 +18,7 @@ Module mdlBackIndex
         Dim i As Long
         Dim j As Integer
 
-        Dim TODOEndFlg As Boolean = False
+        Dim FileOpenFlg As Boolean = False
 
         Dim TempPOSIOutFile As String = "" '書戻しファイル使用の中間ファイル
         Dim TempPOSIOutFile2 As String = ""
@@ -139,10 +139,10 @@ Module mdlBackIndex
 
             For i = 0 To g_B2iPARAData.Para_Main_Input.InFileList.Count - 1
 
-                RepCommentTableOne.Clear()
+                RepCommentTableOne = New List(Of T_TableList)
                 StyleElementList.Clear()
 
-                ' Every pass adds the same RepCommentTableOne instance, cleared at the top of the
+                ' Every pass adds a new RepCommentTableOne instance, created at the top of the
                 ' loop, so the entries of g_RepCommentTable are indexed by i in step with
                 ' InFileList.
                 g_RepCommentTable.Add(RepCommentTableOne)
@@ -273,7 +273,7 @@ Module mdlBackIndex
 
                     'ドキュメントオープン
 
-                    If F_OpenMCB2File(g_AppMCB2, ObjectTemp, g_B2iPARAData.Para_Main_Back.BackFileList(CInt(i)).FileName, TODOEndFlg, ErrMessage, False) = False Then
+                    If F_OpenMCB2File(g_AppMCB2, ObjectTemp, g_B2iPARAData.Para_Main_Back.BackFileList(CInt(i)).FileName, FileOpenFlg, ErrMessage, False) = False Then
                         ErrMessage = "ドキュメントオープンエラー"
                         Return False
                     End If
@@ -324,7 +324,7 @@ Module mdlBackIndex
 
                     'ドキュメントクローズ
 
-                    If TODOEndFlg = True Then
+                    If FileOpenFlg = True Then
 
                         If F_CloseMCB2File(g_AppMCB2, ObjectTemp, g_B2iPARAData.Para_Main_Back.BackFileList(CInt(i)).FileName) = False Then
                             ErrMessage = "出力ファイルクローズ時のエラー"

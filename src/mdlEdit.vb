@@ -42,7 +42,7 @@ Module mdlEdit
             Try
                 FileOpen(5, OutTextFile, OpenMode.Output)
             Catch ex As Exception
-                Return False
+                Throw
             End Try
             Dim sLine As String
             For iRows = 1 To Rows
@@ -54,7 +54,7 @@ Module mdlEdit
                     End If
                     ' Text is the cell's displayed, formatted string, such as "1,234.50", not its
                     ' raw value.
-                    sLine = sLine & oBook.WorkSheets(SheetName).Cells(iRows, iColumns).Text
+                    sLine = sLine & oBook.WorkSheets(SheetName).UsedRange.Cells(iRows, iColumns).Text
                 Next iColumns
                 PrintLine(5, sLine)
             Next iRows
@@ -63,6 +63,7 @@ Module mdlEdit
             F_MRComObject(oExcel)
             Return True
         Catch ex As Exception
+            F_QuitExcel(oExcel, oBook)
             Return False
         Finally
             ' File number 5 is closed on every exit path, including failures.
@@ -100,6 +101,7 @@ Module mdlEdit
             F_MRComObject(oExcel)
             Return True
         Catch ex As Exception
+            F_QuitExcel(oExcel, oBook)
             Return False
         Finally
             System.GC.Collect()

@@ -118,6 +118,13 @@ Public Class Tab2Tests
         p.P2_NumText = "上%N／下%N"
         p.P2_DarcyAddCheck = True
         Assert.Contains("山" & vbTab & "上3,4,5,下9", RunTab2(p))
+        '…続くノンブルには、そのファイルの付加文字列にある番号だけ（ほかのファイルの段番号は付けない）
+        Dim p2 As IndexDialogPara = NewPara(NewDirWithInfo(), "索引ID", g_SortName(0))
+        File.AppendAllText(p2.P2_inFileNameText, "中|き||木||N|しょくぶつ|2_7|木|14|1|N|N".Replace("|", vbTab) & vbCrLf, Encoding.Default)
+        p2.P2_NumAddCheck = True
+        p2.P2_DarcyAddCheck = True
+        p2.P2_NumText = "上%N-%D／下%N"
+        Assert.Contains("木" & vbTab & "上3-2,下10,14", RunTab2(p2))
         p.P2_DarcyAddCheck = False
 
         'ノンブルを出力しない
@@ -321,11 +328,14 @@ Public Class Tab2Tests
         Environment.SetEnvironmentVariable("STUB_OPEN_LOG", log)
         g_MakeIndexErrCheck = True
         Try
-            File.AppendAllText(info, "大|やま||山|x|N|ちめい|2_7|山|14|1|N|N".Replace("|", vbTab) & vbCrLf, Encoding.Default)
+            File.AppendAllText(info, "大|やま||山|x|N|ちめい|2_7|山|14|1|N|N".Replace("|", vbTab) & vbCrLf & "大|やま||山||N|ちめい|1_3|山|15|1|N|N".Replace("|", vbTab) & vbCrLf, Encoding.Default)
             frm.P2_inFileNameText.Text = info
 
             Assert.Contains("索引情報ファイルの書式に問題がある可能性があります。", Assert.Single(F_AnswerMessages(Sub() frm.RunBut1.PerformClick(), DialogResult.Yes)))
-            Assert.Contains("15行目の「関係」", File.ReadAllText(WaitOpened(log)))
+            Dim report As String = File.ReadAllText(WaitOpened(log))
+            Assert.Contains("15行目の「関係」", report)
+            '重複した id は、先に使われた行の番号を示す
+            Assert.Contains("16行目の「id」=3行目 と重複", report)
             Assert.False(File.Exists(frm.P2_outFileNameText.Text))
         Finally
             g_MakeIndexErrCheck = False

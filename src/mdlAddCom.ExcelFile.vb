@@ -45,6 +45,7 @@ Partial Module mdlAddCom
             Call F_MRComObject(xlApp)
             Return (True)
         Catch ex As Exception
+            Call F_QuitExcel(xlApp, xlBook)
             Return (False)
         Finally
             ' Collecting lets the released COM objects free the Excel process.
@@ -85,7 +86,7 @@ Partial Module mdlAddCom
             Next
             If Not blnFind Then
                 xlSheet.Worksheets.Add
-                sFileName = xlSheet.Worksheets.name
+                sFileName = xlSheet.ActiveSheet.Name
                 xlSheet.Worksheets(sFileName).Name = SheetName
             End If
 
@@ -134,14 +135,18 @@ Partial Module mdlAddCom
                 Clipboard.Clear()
                 xlApp.Application.Workbooks(F_GetFileName(ExcelFile)).Save()
             Catch ex As Exception
+                Return (False)
             End Try
             xlApp.Quit()
             Call F_MRComObject(xlSheet)
             Call F_MRComObject(xlApp)
+            xlSheet = Nothing
+            xlApp = Nothing
             Return (True)
         Catch ex As Exception
             Return (False)
         Finally
+            Call F_QuitExcel(xlApp, xlSheet)
             GC.Collect()
         End Try
 
