@@ -93,7 +93,7 @@ Module mdlExecution
             str = "う"
         ElseIf InStr(1, "えぇけげせぜてでねへべぺめれ", MOJI) > 0 Then
             str = "え"
-        ElseIf InStr(1, "おぉこごそとどのほぼぽもよょろを", MOJI) > 0 Then
+        ElseIf InStr(1, "おぉこごそぞとどのほぼぽもよょろを", MOJI) > 0 Then
             str = "お"
         ElseIf InStr(1, "アァカガサザタダナハバパマヤャラワ", MOJI) > 0 Then
             str = "ア"
@@ -612,12 +612,11 @@ Module mdlExecution
                                 Next
 
                                 '順番に加えていく
-                                For n1 = 0 To sakusa - nomsa - 1
+                                For n1 = 0 To SakuArray.Count - 1
                                     '最終扱いになっている開始タグに【ネストチェック】が付いていたらサーチする。
                                     If (Right(SakuArray(n1), nomlink.Length) <> nomlink) Then
-                                        ' Only the first sakusa - nomsa positions are visited. The
-                                        ' unmarked ones among them are the tags still open, and
-                                        ' they receive the text that follows this end tag.
+                                        ' The unmarked entries are the tags still open, and they
+                                        ' receive the text that follows this end tag.
                                         SakuArray(n1) = SakuArray(n1) + fullonestr1
                                     End If
                                 Next
@@ -777,7 +776,7 @@ Module mdlExecution
                         Next
                         ' Inner POSI, start and end tags are stripped, leaving the plain text of
                         ' this tag and of everything nested in it.
-                        sakustr = Regex.Replace(sakustr, "【＜】C POSI(.+?)【＞】", "")
+                        sakustr = Regex.Replace(sakustr, "【＜】C POSI(.*?)【＞】", "")
                         sakustr = Regex.Replace(sakustr, "【＜】C 索引=(.+?)>", "")
                         sakustr = Regex.Replace(sakustr, "【＜】C /索引【＞】", "")
                         sakuInfo = sakudata + sakustr
@@ -1348,10 +1347,10 @@ Module mdlExecution
 
             'C　POSIタグを削除　
             If onestr.Contains("<C POSI") Then
-                While onestr.Contains("<C POSI")
+                While Regex.IsMatch(onestr, "<C POSI([^<>]*)>")
                     ' Escaped brackets were masked above, so they do not stop the [^<>] match
                     ' inside a POSI tag.
-                    onestr = Regex.Replace(onestr, "<C POSI([^<>]+)>", "")
+                    onestr = Regex.Replace(onestr, "<C POSI([^<>]*)>", "")
                 End While
             End If
 
@@ -1411,8 +1410,8 @@ Module mdlExecution
 
             'C　POSIタグを削除　ページ情報を含めない場合
             If Readstr.Contains("<C POSI") AndAlso PageInfo = False Then
-                While Readstr.Contains("<C POSI")
-                    Readstr = Regex.Replace(Readstr, "<C POSI([^<>]+)>", "")
+                While Regex.IsMatch(Readstr, "<C POSI([^<>]*)>")
+                    Readstr = Regex.Replace(Readstr, "<C POSI([^<>]*)>", "")
                 End While
             End If
 
@@ -1512,8 +1511,8 @@ Module mdlExecution
 
             'C　POSIタグを削除　ページ情報を含めない場合
             If PageInfo = False AndAlso InStr(Readstr, "<C POSI") > 0 Then
-                While InStr(Readstr, "<C POSI") > 0
-                    Readstr = Regex.Replace(Readstr, "<C POSI([^<>]+)>", "")
+                While Regex.IsMatch(Readstr, "<C POSI([^<>]*)>")
+                    Readstr = Regex.Replace(Readstr, "<C POSI([^<>]*)>", "")
                 End While
             End If
 
@@ -1642,9 +1641,11 @@ Module mdlExecution
                                     For j = x + 1 To UBound(tmparray)
                                         If Left(tmparray(j), 3) = "/索引" Then
                                             n = n + 1
+                                        ElseIf Left(tmparray(j), 3) = "索引=" Then
+                                            ln = ln + 1
                                         End If
-                                        ' ln stays 1, so the first end-tag element after this
-                                        ' start tag is the one marked.
+                                        ' ln counts this tag and the index tags opened inside it,
+                                        ' so the end-tag element that closes this tag is marked.
                                         If ln = n Then
                                             ' Mid from 5 drops the four characters /索引> and keeps
                                             ' the text after the end tag. The marker makes step 4
@@ -1819,25 +1820,25 @@ Module mdlExecution
         Dim tmpstr As String = ""
         tmpstr = OneString
         Dim moji As String
-        ' Substring past the end of the string throws, so a \ or # with too few characters after
-        ' it raises an exception that is not caught here. Indexing is by UTF-16 code unit, so a
-        ' surrogate pair becomes two entries.
+        ' The characters after a \ or # are read with Mid, which gives a shorter string past the
+        ' end, so a \ or # with too few characters after it stays an entry of its own. Indexing is
+        ' by UTF-16 code unit, so a surrogate pair becomes two entries.
         Do While tmpstr.Length <> 0
             moji = tmpstr.Substring(0, 1)
 
             If moji = "\" Then
-                If LCase(tmpstr.Substring(1, 1)) = "u" Then
-                    If Not Regex.IsMatch(tmpstr.Substring(2, 8), "^[a-fA-F0-9]+$") Then
+                If LCase(Mid(tmpstr, 2, 1)) = "u" Then
+                    If Not Regex.IsMatch(Mid(tmpstr, 3, 8), "^[a-fA-F0-9]{8}$") Then
                         pickstr.Add(moji)
                         tmpstr = tmpstr.Substring(1)
                     Else
                         pickstr.Add(tmpstr.Substring(0, 10))
                         tmpstr = tmpstr.Substring(10)
                     End If
-                ElseIf tmpstr.Substring(1, 1) = "_" Then
-                    If LCase(tmpstr.Substring(2, 1)) = "c" Then
+                ElseIf Mid(tmpstr, 2, 1) = "_" Then
+                    If LCase(Mid(tmpstr, 3, 1)) = "c" Then
                         ' \_c followed by five digits forms one 8-character unit.
-                        If Not Regex.IsMatch(tmpstr.Substring(3, 5), "^[0-9]+$") Then
+                        If Not Regex.IsMatch(Mid(tmpstr, 4, 5), "^[0-9]{5}$") Then
                             pickstr.Add(moji)
                             tmpstr = tmpstr.Substring(1)
                         Else
@@ -1845,16 +1846,16 @@ Module mdlExecution
                             tmpstr = tmpstr.Substring(8)
 
                         End If
-                    ElseIf LCase(tmpstr.Substring(2, 1)) = "n" Then
-                        If Not Regex.IsMatch(tmpstr.Substring(3, 4), "^[0-9]+$") Then
+                    ElseIf LCase(Mid(tmpstr, 3, 1)) = "n" Then
+                        If Not Regex.IsMatch(Mid(tmpstr, 4, 4), "^[0-9]{4}$") Then
                             pickstr.Add(moji)
                             tmpstr = tmpstr.Substring(1)
                         Else
                             ' \_n or \_a followed by four digits and a colon forms a 9-character
                             ' unit that includes the character after the colon. That unit is taken
                             ' only when the character is not a letter or digit.
-                            If tmpstr.Substring(7, 1) = ":" Then
-                                If Not Regex.IsMatch(tmpstr.Substring(8, 1), "^[a-zA-Z0-9]+$") Then
+                            If Mid(tmpstr, 8, 1) = ":" Then
+                                If Mid(tmpstr, 9, 1) <> "" AndAlso Not Regex.IsMatch(Mid(tmpstr, 9, 1), "^[a-zA-Z0-9]+$") Then
                                     pickstr.Add(tmpstr.Substring(0, 9))
                                     tmpstr = tmpstr.Substring(9)
                                 Else
@@ -1866,13 +1867,13 @@ Module mdlExecution
                                 tmpstr = tmpstr.Substring(1)
                             End If
                         End If
-                    ElseIf LCase(tmpstr.Substring(2, 1)) = "a" Then
-                        If Not Regex.IsMatch(tmpstr.Substring(3, 4), "^[0-9]+$") Then
+                    ElseIf LCase(Mid(tmpstr, 3, 1)) = "a" Then
+                        If Not Regex.IsMatch(Mid(tmpstr, 4, 4), "^[0-9]{4}$") Then
                             pickstr.Add(moji)
                             tmpstr = tmpstr.Substring(1)
                         Else
-                            If tmpstr.Substring(7, 1) = ":" Then
-                                If Not Regex.IsMatch(tmpstr.Substring(8, 1), "^[a-zA-Z0-9]+$") Then
+                            If Mid(tmpstr, 8, 1) = ":" Then
+                                If Mid(tmpstr, 9, 1) <> "" AndAlso Not Regex.IsMatch(Mid(tmpstr, 9, 1), "^[a-zA-Z0-9]+$") Then
                                     pickstr.Add(tmpstr.Substring(0, 9))
                                     tmpstr = tmpstr.Substring(9)
                                 Else
@@ -1899,13 +1900,13 @@ Module mdlExecution
             ElseIf moji = "#" Then
                 ' # followed by seven digits forms a unit ending either in ; (9 characters) or in
                 ' (x); (12 characters, where x is any single character).
-                If Not Regex.IsMatch(tmpstr.Substring(1, 7), "^[0-9]+$") Then
+                If Not Regex.IsMatch(Mid(tmpstr, 2, 7), "^[0-9]{7}$") Then
                     pickstr.Add(moji)
                     tmpstr = tmpstr.Substring(1)
                 Else
-                    If tmpstr.Substring(8, 1) = "(" Then
-                        If tmpstr.Substring(10, 1) = ")" Then
-                            If tmpstr.Substring(11, 1) = ";" Then
+                    If Mid(tmpstr, 9, 1) = "(" Then
+                        If Mid(tmpstr, 11, 1) = ")" Then
+                            If Mid(tmpstr, 12, 1) = ";" Then
                                 pickstr.Add(tmpstr.Substring(0, 12))
                                 tmpstr = tmpstr.Substring(12)
                             Else
@@ -1916,7 +1917,7 @@ Module mdlExecution
                             pickstr.Add(moji)
                             tmpstr = tmpstr.Substring(1)
                         End If
-                    ElseIf tmpstr.Substring(8, 1) = ";" Then
+                    ElseIf Mid(tmpstr, 9, 1) = ";" Then
                         pickstr.Add(tmpstr.Substring(0, 9))
                         tmpstr = tmpstr.Substring(9)
                     Else

@@ -79,6 +79,11 @@ Public Class Tab1Tests
         Dim log As String = File.ReadAllText(Path.Combine(d, "run.log"))
         Assert.Contains(CStr(logNo) & vbTab & "索引抽出処理" & vbTab & "○", log)
         Assert.Contains("2" & vbTab & "索引抽出処理", log)
+
+        ' 索引の囲む文字列の中のページ情報タグは、属性が無くても外れ、後ろの文字は残る
+        File.WriteAllText(p.P1_InFileList(1), "<C 索引=""大"" よみ=""もも"">桃<C POSI>花<C POSI s=本文 p=2,2 b=1>杏<C /索引>" & vbCrLf, Encoding.Default)
+        Assert.True(Run1(p, d, msg, logNo), msg)
+        Assert.Equal("桃花杏", File.ReadAllLines(p.P1_outFileNameText, Encoding.Default)(2).Split(ChrW(9))(8))
     End Sub
 
     <Fact>

@@ -91,6 +91,16 @@ Public Class Tab2Tests
         Assert.Equal(Expected, Headwords(RunTab2(p)))
     End Sub
 
+    ''' <summary>よみの「ー」は直前のかなの母音で並べる：ぞー は ぞお として ぞか より前。</summary>
+    <Fact>
+    Public Sub Tab2_SortsALongVowelMarkAsTheVowelOfTheKanaBefore()
+        Dim d As String = NewDirWithInfo()
+        File.WriteAllText(Path.Combine(d, "info.txt"), ("大|ぞか||象貝||N|どうぶつ|1_1|象貝|3|1|N|N" & vbCrLf &
+                                                        "大|ぞー||ゾーン||N|ちめい|1_2|ゾーン|4|1|N|N" & vbCrLf).Replace("|", vbTab), Encoding.Default)
+
+        Assert.Equal("ゾーン 象貝", Headwords(RunTab2(NewPara(d, "索引ID", g_SortName(0)))))
+    End Sub
+
     <Fact>
     Public Sub Tab2_JoinsNombres_MakesRanges_AddsTextPerFile_AndMarksDitto()
         Dim d As String = NewDirWithInfo()

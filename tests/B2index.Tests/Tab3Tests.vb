@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Threading.Tasks
 
 ''' <summary>
 ''' ３．本文書き戻し（Run4_Compile）と、１→２→３の一括実行。
@@ -45,9 +46,13 @@ Public Class Tab3Tests
         Next
         File.WriteAllLines(p.P3_infoFileNameText, rows, Encoding.Default)
         Dim msg As String = ""
+        ' 属性の無いページ情報タグ（索引抽出はそのまま _ID に残す）も外れ、書き戻しは止まらずに終わる
+        File.AppendAllText(p.P3_IDFileList(1), "<C POSI>おわり" & vbCrLf, Encoding.Unicode)
 
         p.P3_PageTagLeaveCheck = False
-        Assert.True(Run4(p, d, msg), msg)
+        Dim run As Task(Of Boolean) = Task.Run(Function() Run4(p, d, msg))
+        Assert.True(run.Wait(TimeSpan.FromSeconds(60)), "書き戻しが終わらない")
+        Assert.True(run.Result, msg)
 
         Dim backA As String = File.ReadAllText(p.P3_BackFileList(0))
         Assert.Contains("<C 索引=""大"" よみ=""おうとう"" 印刷=""桜桃"">桜<C /索引>は春に咲く。", backA)
@@ -55,7 +60,9 @@ Public Class Tab3Tests
         Assert.DoesNotContain("<C POSI", backA)
         Assert.DoesNotContain(" id=", backA)
         Assert.Equal(1, backA.Split({"<C /索引>"}, StringSplitOptions.None).Length - 1)
-        Assert.Contains("<C 索引=""大"" よみ=""はな"" キー=""花"" 関係=3 分類=""植物"" m=Y>花<C /索引>", File.ReadAllText(p.P3_BackFileList(1)))
+        Dim backB As String = File.ReadAllText(p.P3_BackFileList(1))
+        Assert.Contains("<C 索引=""大"" よみ=""はな"" キー=""花"" 関係=3 分類=""植物"" m=Y>花<C /索引>", backB)
+        Assert.DoesNotContain("<C POSI", backB)
 
         ' ページ情報を残す
         p.P3_BackFileList = New ArrayList From {Path.Combine(d, "a_keep.txt"), Path.Combine(d, "b_keep.txt")}
